@@ -323,6 +323,36 @@ Public Class AVI
 
 
 #Region "BASIC-ROUTINES"
+    ''' <summary>
+    ''' Reads the record at SeekIndex: its ID, the size of its data and, for RIFF and LIST, the list
+    ''' type. Size is the whole step to the next record, header and pad byte included. avih, strh
+    ''' and strf are decoded into DATA, strf with the stream type of the strh before it.
+    ''' </summary>
+    Private Function __get_id(ByVal SeekIndex As Long, ByVal Length As Long, ByVal ParentName As String, ByVal TRACKTYPE As String) As ID_RECORD
+        Dim RET As New ID_RECORD
+        RET.Index = SeekIndex
+        RET.ID = IOS.__str(SeekIndex, False, 4)
+        RET.Length = IOS.__int32
+        ' Data is padded to an even size, and the pad byte is not counted in the size field.
+        RET.Size = 8 + RET.Length + (RET.Length And 1)
+        If RET.ID = "RIFF" OrElse RET.ID = "LIST" Then
+            RET.Type = NORRALIN.TYPE_OF_RECORD.AVI_LIST
+            RET.FourCC = IOS.__str(False, 4)
+            RET.Path = RET.FourCC
+        Else
+            RET.Type = NORRALIN.TYPE_OF_RECORD.AVI_CHUNK
+            RET.FourCC = ""
+            RET.Path = RET.ID
+        End If
+        If ParentName <> "" Then RET.Path = ParentName & "\" & RET.Path
+        Select Case RET.ID
+            Case "avih" : RET.DATA = __avih(SeekIndex + 8)
+            Case "strh" : RET.DATA = __strh(SeekIndex + 8)
+            Case "strf" : RET.DATA = __strf(SeekIndex + 8, TRACKTYPE)
+        End Select
+        Return RET
+    End Function
+
     'Returns the list of all ID from the 
     'specified location of the source
     'all ID are indexed in this list 

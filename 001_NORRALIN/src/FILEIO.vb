@@ -141,7 +141,7 @@ Partial Public Class FILEIO
     Public Property __byte(ByVal SeekIndex As Long) As Byte
         Get
             varSeekIndex = SeekIndex
-            Return __byte
+            Return __byte()
         End Get
         Set(ByVal value As Byte)
             varSeekIndex = SeekIndex

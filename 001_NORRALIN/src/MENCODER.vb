@@ -165,8 +165,8 @@ Public Class MENCODER
     ''' </summary>
     Public Function __wait(Optional ByVal MaximumWaitTime As Double = Double.MaxValue) As Boolean
         Dim varTimerIn As Double
-        varTimerIn = Timer
-        Do While ((Timer - varTimerIn) < MaximumWaitTime)
+        varTimerIn = DateAndTime.Timer
+        Do While ((DateAndTime.Timer - varTimerIn) < MaximumWaitTime)
             If DOEVENTS IsNot Nothing Then DOEVENTS()
             If __done Then Exit Do
         Loop
@@ -468,13 +468,14 @@ Public Class MENCODER
                 End Select
                 varNewVal &= ":aq=" & varAudioQuality.ToString
                 varNewVal &= ":padding=3"
+                varAudioOption = varNewVal
             Case Else
                 varNewVal = " -oac lavc -lavcopts acodec=" & varAudioCodec.ToString.ToLower
                 varNewVal &= ":abitrate=" & varAudioBitRate.ToString
                 varAudioOption = varNewVal & " -channels 2"
         End Select
-        varNewVal &= " -af volnorm"
-        varNewVal &= " -srate " & varAudioSampleRate.ToString
+        varAudioOption &= " -af volnorm"
+        varAudioOption &= " -srate " & varAudioSampleRate.ToString
 
     End Sub
     Public Property __opt_audio_codec() As AUDIO_CODEC

@@ -106,8 +106,8 @@ Public Class MP4BOX
         ' Timer counts seconds since midnight. With MaximumWaitTime 5 this returns after about
         ' five seconds even if the tool is still running. A False result means the job has not
         ' finished.
-        Dim T As Double = Timer
-        While (Timer - T < MaximumWaitTime)
+        Dim T As Double = DateAndTime.Timer
+        While (DateAndTime.Timer - T < MaximumWaitTime)
             ' Each pass calls DOEVENTS so a caller on a form can keep handling messages while it
             ' waits.
             If DOEVENTS IsNot Nothing Then DOEVENTS.Invoke()

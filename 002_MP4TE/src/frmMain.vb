@@ -13,7 +13,7 @@ Public Class frmMain
     Dim varWork As String = ""
     Dim ITEMS() As ListViewItem
     Dim MI As New MediaInfo("", True)
-    Dim TOOL_COMMON As New COMMON(BYTE_ORDER.LITTLE_ENDIAN)
+    Dim TOOL_COMMON As New NORRALIN.COMMON(BYTE_ORDER.INTEL)
     Dim FORM_PROCESS As frmProcess = Nothing
 
 
@@ -102,6 +102,7 @@ Private Sub txtWorkingFolder_Click(ByVal sender As Object, ByVal e As EventArgs)
     fbd.ShowNewFolderButton = True
     If fbd.ShowDialog() = Windows.Forms.DialogResult.OK Then txtWorkingFolder.Text = fbd.SelectedPath
     If Not txtWorkingFolder.Text.StartsWith("{") Then If Not txtWorkingFolder.Text.EndsWith("\") Then txtWorkingFolder.Text &= "\"
+    varWork = txtWorkingFolder.Text
 End Sub
 
 Private Sub lvList_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles lvList.DoubleClick
@@ -421,24 +422,24 @@ Private Function STAGE_001_TRANSCODING(ByVal RECORD As TRACK_LIST_RECORD) As Boo
                 MENCODER.__opt_video_bitrate = RECORD.VIDEO.Bitrate \ 1000
             End If
         Case Else
-            ' The number comes from the enum member name with "_" and "kpbs" removed. Renaming the
-            ' members breaks this conversion.
-            MENCODER.__opt_video_bitrate = Config.VideoBitRate.ToString.Replace("_", "").Replace("kpbs", "")
+            ' The number comes from the enum member name with "_" and "kbps" or "kpbs" removed.
+            ' Renaming the members breaks this conversion.
+            MENCODER.__opt_video_bitrate = Config.VideoBitRate.ToString.Replace("_", "").Replace("kpbs", "").Replace("kbps", "")
     End Select
 
     Select Case Config.VideoTransCodeMethod
-        Case VideoTransCodeMethod.iPod
-            MENCODER.__opt_video_codec = MENCODER.VIDEO_CODEC.MPEG4
+        Case VideoTransCodeMethod._H264_FAST
+            MENCODER.__opt_video_codec = MENCODER.VIDEO_CODEC.X264
             MENCODER.__opt_video_level = 3.0
             MENCODER.__opt_video_CABAC = False
             MENCODER.__opt_video_SPEEDY = True
-        Case VideoTransCodeMethod.iPhone
-            MENCODER.__opt_video_codec = MENCODER.VIDEO_CODEC.MPEG4
+        Case VideoTransCodeMethod._H264
+            MENCODER.__opt_video_codec = MENCODER.VIDEO_CODEC.X264
             MENCODER.__opt_video_level = 3.0
             MENCODER.__opt_video_CABAC = False
-            MENCODER.__opt_video_SPEEDY = True
-        Case VideoTransCodeMethod.H264
-            MENCODER.__opt_video_codec = MENCODER.VIDEO_CODEC.H264
+            MENCODER.__opt_video_SPEEDY = False
+        Case VideoTransCodeMethod._XVID
+            MENCODER.__opt_video_codec = MENCODER.VIDEO_CODEC.XVID
             MENCODER.__opt_video_BVOP = False
             MENCODER.__opt_video_SPEEDY = False
     End Select
@@ -452,9 +453,9 @@ Private Function STAGE_001_TRANSCODING(ByVal RECORD As TRACK_LIST_RECORD) As Boo
                 MENCODER.__opt_video_height = CInt(RECORD.VIDEO.Height * 640 / RECORD.VIDEO.Width)
             End If
         Case Else
-            ' The member name, with "_" removed, is split on "X" into width and height. For
-            ' example, "_320X240" gives 320 and 240.
-            param = Config.VideoScreenSize.ToString.Replace("_", "").Split("X")
+            ' The member name, with "_" removed, is split on "x" into width and height. For
+            ' example, "_320x240" gives 320 and 240.
+            param = Config.VideoScreenSize.ToString.Replace("_", "").Split("x")
             MENCODER.__opt_video_width = param(0)
             MENCODER.__opt_video_height = param(1)
     End Select
@@ -465,7 +466,7 @@ Private Function STAGE_001_TRANSCODING(ByVal RECORD As TRACK_LIST_RECORD) As Boo
 
     MENCODER.__opt_video_globalheader = True
 
-    MENCODER.__opt_audio_codec = MENCODER.AUDIO_CODEC.MP4A
+    MENCODER.__opt_audio_codec = MENCODER.AUDIO_CODEC.AAC
     MENCODER.__opt_audio_normalize = True
     MENCODER.__opt_audio_qulaity = 5
 
@@ -479,7 +480,7 @@ Private Function STAGE_001_TRANSCODING(ByVal RECORD As TRACK_LIST_RECORD) As Boo
                 MENCODER.__opt_audio_bitrate = RECORD.AUDIO(0).BitRate \ 1000
             End If
         Case Else
-            MENCODER.__opt_audio_bitrate = Config.AudioBitRate.ToString.Replace("_", "").Replace("kpbs", "")
+            MENCODER.__opt_audio_bitrate = Config.AudioBitRate.ToString.Replace("_", "").Replace("kpbs", "").Replace("kbps", "")
     End Select
 
 
@@ -539,9 +540,10 @@ Private Function STAGE_001_REMUXING(ByVal RECORD As TRACK_LIST_RECORD) As Boolea
                 AUDIO_BITRATE = RECORD.AUDIO(INDEX).BitRate
                 Select Case Config.AudioBitRate
                     Case AudioBitRate._Automatic
-                        If AUDIO_BITRATE > 160 Then AUDIO_BITRATE = 160
+                        If AUDIO_BITRATE > 160000 Then AUDIO_BITRATE = 160000
                     Case Else
-                        AUDIO_BITRATE = Config.AudioBitRate.ToString.Replace("_", "").Replace("kbps", "")
+                        ' ffmpeg's -ab takes bits per second.
+                        AUDIO_BITRATE = Config.AudioBitRate.ToString.Replace("_", "").Replace("kpbs", "").Replace("kbps", "") * 1000
                 End Select
 
 
@@ -641,8 +643,8 @@ Private Function STAGE_003_FIXING(ByVal RECORD As TRACK_LIST_RECORD) As Boolean
                 For ID = 0 To TRACKLIST.TITLE.Length - 1
                     RECORD_TK = MP4.TRACK(TRACKLIST.TITLE(ID).TrackID)
 
-                    TKHD = RECORD_TK.TKHD.DATA()
-                    HDLR = RECORD_TK.HDLR.DATA()
+                    TKHD = RECORD_TK.TKHD.DATA
+                    HDLR = RECORD_TK.HDLR.DATA
 
                     ' Each subtitle gets one more than the largest flag byte seen so far. For
                     ' example, video 1 and audio 3 give the first subtitle 4 and the second 5.
@@ -664,8 +666,8 @@ Private Function STAGE_003_FIXING(ByVal RECORD As TRACK_LIST_RECORD) As Boolean
                     ' subtitle.
                     HDLR.subtype = "sbtl"
 
-                    RECORD_TK.TKHD.DATA() = TKHD
-                    RECORD_TK.HDLR.DATA() = HDLR
+                    RECORD_TK.TKHD.DATA = TKHD
+                    RECORD_TK.HDLR.DATA = HDLR
 
                     MP4.TRACK(TKHD.track_ID) = RECORD_TK
 
@@ -871,11 +873,11 @@ Public Function PROCESS_VIDEO(ByVal Filename As String) As Boolean
         RECORD = TOOL_COMMON.GET_INFO(Filename)
 
         FORMAT = RECORD.Format
-        If FORMAT = NORRALIN.MEDIA_FORMAT.NONE_OR_UNKNOWN Then
+        If FORMAT = NORRALIN.MEDIA_FORMAT.UNKNOWN Then
             Message("Error : Unknown file format '" & Filename)
-        ElseIf FORMAT = NORRALIN.MEDIA_FORMAT.INVALID_FILE Then
+        ElseIf FORMAT = NORRALIN.MEDIA_FORMAT.UNSUPPORTED Then
             Message("Error : Unsupported file format '" & Filename)
-        ElseIf FORMAT = NORRALIN.MEDIA_FORMAT.NOT_EXIST_FILE Then
+        ElseIf FORMAT = NORRALIN.MEDIA_FORMAT.INVALID Then
             Message("Error : Invalid file format '" & Filename)
         Else
             If LISTS Is Nothing Then

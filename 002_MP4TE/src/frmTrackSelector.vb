@@ -67,7 +67,7 @@ Public Class frmTrackSelector
             Case "H264" : '
             Case "AVC1" : '
         End Select
-        txt += Me.Width & "x" & Me.Height & " "
+        txt += Video.Width & "x" & Video.Height & " "
         txt += Video.FPS & "fps "
         ' Integer division drops the remainder: 1500999 bps shows as 1500kbps.
         txt += Video.Bitrate \ 1000 & "kbps "
@@ -246,6 +246,33 @@ Public Class frmTrackSelector
             varTrack.TITLE(clbAddon.SelectedIndex).FontSize = CSng(Val(txtFont.Text.Trim.Split(",")(1).Trim))
             SetRecordTitle(clbAddon, varTrack.TITLE)
         End If
+    End Sub
+
+    Private Sub SelectAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectAllToolStripMenuItem.Click
+        For i As Integer = 0 To clbAddon.Items.Count - 1
+            clbAddon.SetItemChecked(i, True)
+        Next
+    End Sub
+
+    Private Sub ClearAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearAllToolStripMenuItem.Click
+        For i As Integer = 0 To clbAddon.Items.Count - 1
+            clbAddon.SetItemChecked(i, False)
+        Next
+    End Sub
+
+    Private Sub RemoveSelectedToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RemoveSelectedToolStripMenuItem.Click
+        Dim idx As Integer = clbAddon.SelectedIndex
+        If idx < 0 Then Exit Sub
+        ' Later titles move down one place, so list lines keep matching TITLE indices.
+        For i As Integer = idx To varTrack.TITLE.Length - 2
+            varTrack.TITLE(i) = varTrack.TITLE(i + 1)
+        Next
+        If varTrack.TITLE.Length = 1 Then
+            varTrack.TITLE = Nothing
+        Else
+            ReDim Preserve varTrack.TITLE(varTrack.TITLE.Length - 2)
+        End If
+        clbAddon.Items.RemoveAt(idx)
     End Sub
 
     Private Sub txtFont_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtFont.Click

@@ -43,7 +43,7 @@ Public Class frmAdvanced
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        Dispose()
+        Close()
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
@@ -57,7 +57,7 @@ Public Class frmAdvanced
         Config.AudioBitRate = cbBitRate.SelectedIndex
         Config.AudioNomalization = chkNormalize.Checked
 
-        Dispose()
+        Close()
     End Sub
 
 End Class

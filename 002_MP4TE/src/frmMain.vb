@@ -949,6 +949,7 @@ Public Function PROCESS_TITLE(ByVal SubFolder As String, ByVal Filename As Strin
 
         ' An .smi whose base name already matched an .srt is skipped below, so the .srt wins.
         TEMP_LIST = TOOL_COMMON.__getfilelist(SubFolder, Title_Name & " [???].smi")
+        If TEMP_LIST IsNot Nothing Then TEMP_LIST = Array.ConvertAll(TEMP_LIST, Function(Name) SubFolder & Name)
 
         If File.Exists(SubFolder & Title_Name & ".smi") Then
             If TEMP_LIST Is Nothing Then

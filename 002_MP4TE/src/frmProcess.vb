@@ -95,8 +95,9 @@ Public Class frmProcess
                 lbMessage.Text = Value
             End If
             lstLog.Items.Add(Value)
-            ' Selecting the last item keeps the newest line in view.
-            lstLog.SelectedIndex = lstLog.Items.Count - 1
+            ' Selecting the last item keeps the newest line in view. Mono's hidden list has no item
+            ' layout and throws on a selection.
+            If lstLog.Visible Then lstLog.SelectedIndex = lstLog.Items.Count - 1
         End Set
     End Property
 
@@ -113,7 +114,7 @@ Public Class frmProcess
         Set(ByVal Value As String)
             Value = (Value & "").Trim
             lstLog.Items.Add(Value)
-            lstLog.SelectedIndex = lstLog.Items.Count - 1
+            If lstLog.Visible Then lstLog.SelectedIndex = lstLog.Items.Count - 1
         End Set
     End Property
 

@@ -19,4 +19,5 @@ gcc -shared -fPIC -O2 -o "$tools/MediaInfo.so" "$here/mediainfo/MediaInfo.c" -ld
 for t in ffmpeg mencoder mp4box; do
     install -m 755 "$here/$t.exe" "$tools/$t.exe"
 done
+install -m 644 "$here/monopath.sh" "$tools/monopath.sh"
 echo "laid stand-ins in $tools"

@@ -24,7 +24,7 @@ Friend Module Media
     ''' Runs ffmpeg with Arguments, writing Filename, two seconds of 320x240 test picture.
     ''' </summary>
     Friend Function Make(ByVal Filename As String, ByVal Arguments As String) As String
-        Dim Info As New ProcessStartInfo("ffmpeg", "-v error -y -f lavfi -i testsrc=size=320x240:rate=25 -f lavfi -i sine=frequency=440 -t 2 " & Arguments & " """ & Filename & """")
+        Dim Info As New ProcessStartInfo("ffmpeg", "-v error -y -f lavfi -i testsrc=size=320x240:rate=25 -f lavfi -i sine=frequency=440 " & Arguments & " -t 2 """ & Filename & """")
         Info.UseShellExecute = False
         Using Run As Process = Process.Start(Info)
             Run.WaitForExit()

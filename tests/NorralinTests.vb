@@ -212,3 +212,58 @@ Public Class MencoderTests
     End Sub
 
 End Class
+
+Public Class Mp4Tests
+
+    <Fact>
+    Public Sub LoadVideoReadsTheTracksOfAnMp4AndAnM4v()
+        Dim Folder As String = NewFolder("mp4")
+        Dim List As TRACK_LIST_RECORD = New COMMON().LOAD_VIDEO(MakeH264Mp4(Folder & "a.mp4", WriteSrt(Folder & "a.srt")))
+        Assert.Equal(MEDIA_FORMAT.MP4, List.Format)
+        Assert.Equal("avc1", List.VIDEO.Format)
+        Assert.Equal(320, List.VIDEO.Width)
+        Assert.Equal(240, List.VIDEO.Height)
+        Assert.InRange(List.VIDEO.Length, 1900, 2100)
+        Assert.Equal("mp4a", List.AUDIO(0).Format)
+        Assert.Equal(44100, List.AUDIO(0).SamplingRate)
+        Assert.Equal("tx3g", List.TITLE(0).Format)
+        Assert.Equal("kor", List.TITLE(0).Language)
+        Assert.Equal(3, List.TITLE(0).TrackID)
+
+        File.Copy(Folder & "a.mp4", Folder & "a.m4v")
+        Assert.Equal(MEDIA_FORMAT.M4V, New COMMON().LOAD_VIDEO(Folder & "a.m4v").Format)
+        File.WriteAllText(Folder & "text.mp4", "not an mp4 at all")
+        Assert.Equal(MEDIA_FORMAT.INVALID, New COMMON().LOAD_VIDEO(Folder & "text.mp4").Format)
+    End Sub
+
+    <Fact>
+    Public Sub TrackWritesBackItsHeadersInPlace()
+        Dim Folder As String = NewFolder("mp4-write")
+        Dim Name As String = MakeH264Mp4(Folder & "a.mp4", WriteSrt(Folder & "a.srt"))
+        Dim Before() As Byte = File.ReadAllBytes(Name)
+
+        Dim Writer As New MP4(Name)
+        For Each ID As Integer In {1, 2, 3}
+            Writer.TRACK(ID) = Writer.TRACK(ID)
+        Next
+        Assert.Equal(Before, File.ReadAllBytes(Name))
+
+        Dim Record As MP4.TRACK_RECORD = Writer.TRACK(3)
+        Dim TKHD As MP4.tkhd_record = Record.tkhd.DATA
+        Dim HDLR As MP4.hdlr_record = Record.hdlr.DATA
+        TKHD.alternate_group = 5
+        HDLR.subtype = "text"
+        Record.tkhd.DATA = TKHD
+        Record.hdlr.DATA = HDLR
+        Writer.TRACK(3) = Record
+
+        Dim After() As Byte = File.ReadAllBytes(Name)
+        Assert.Equal(Before.Length, After.Length)
+        Assert.Equal(5, Enumerable.Range(0, Before.Length).Count(Function(I) Before(I) <> After(I)))
+        Dim Reader As New MP4(Name)
+        Assert.Equal(CShort(5), CType(Reader.TRACK(3).tkhd.DATA, MP4.tkhd_record).alternate_group)
+        Assert.Equal("text", CType(Reader.TRACK(3).hdlr.DATA, MP4.hdlr_record).subtype)
+        Assert.Equal("tx3g", Reader.TRACKLIST.TITLE(0).Format)
+    End Sub
+
+End Class

@@ -22,14 +22,6 @@ Partial Public Class FILEIO
         Return Result
     End Function
 
-    Private Sub __write(ByVal Data() As Byte)
-        If Not (varBW Is Nothing) Then
-            varBW.BaseStream.Seek(varSeekIndex, SeekOrigin.Begin)
-            varBW.Write(Data, 0, Data.Length)
-            varSeekIndex += Data.Length
-        End If
-    End Sub
-
     ''' <summary>
     ''' Turns bytes between file order and the machine's order, which BitConverter uses. MOTOROLA
     ''' files keep the most significant byte first, INTEL files the least significant.
@@ -46,7 +38,7 @@ Partial Public Class FILEIO
             Return BitConverter.ToInt16(__order(__read(2)), 0)
         End Get
         Set(ByVal value As Short)
-            __write(__order(BitConverter.GetBytes(value)))
+            __byte(2) = __order(BitConverter.GetBytes(value))
         End Set
     End Property
 
@@ -55,7 +47,7 @@ Partial Public Class FILEIO
             Return BitConverter.ToInt32(__order(__read(4)), 0)
         End Get
         Set(ByVal value As Integer)
-            __write(__order(BitConverter.GetBytes(value)))
+            __byte(4) = __order(BitConverter.GetBytes(value))
         End Set
     End Property
 
@@ -64,7 +56,7 @@ Partial Public Class FILEIO
             Return BitConverter.ToInt64(__order(__read(8)), 0)
         End Get
         Set(ByVal value As Long)
-            __write(__order(BitConverter.GetBytes(value)))
+            __byte(8) = __order(BitConverter.GetBytes(value))
         End Set
     End Property
 #End Region
@@ -96,7 +88,7 @@ Partial Public Class FILEIO
                     Data(Index) = 32
                 End If
             Next
-            __write(Data)
+            __byte(Length) = Data
         End Set
     End Property
 #End Region

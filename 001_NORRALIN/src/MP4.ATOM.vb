@@ -89,27 +89,34 @@ Partial Public Class MP4
     End Function
 
     ''' <summary>
-    ''' Version 0 keeps times and duration as Integer, version 1 as Long.
+    ''' A time or duration at the cursor: 32 bits kept as Integer in a version 0 box, 64 bits kept as
+    ''' Long in a version 1 box.
     ''' </summary>
+    Private Property __time(ByVal Version As Byte) As Object
+        Get
+            If Version = 1 Then Return IOS.__int64
+            Return IOS.__int32
+        End Get
+        Set(ByVal value As Object)
+            If Version = 1 Then
+                IOS.__int64 = CLng(value)
+            Else
+                IOS.__int32 = CInt(value)
+            End If
+        End Set
+    End Property
+
     Private Property __tkhd(ByVal SeekIndex As Long) As tkhd_record
         Get
             Dim D As tkhd_record
 
             D.version = IOS.__byte(CLng(SeekIndex))
             D.flags = IOS.__byte(3)
-            If D.version = 1 Then
-                D.creation_time = IOS.__int64
-                D.modification_time = IOS.__int64
-                D.track_ID = IOS.__int32
-                D.reserved00 = IOS.__int32
-                D.duration = IOS.__int64
-            Else
-                D.creation_time = IOS.__int32
-                D.modification_time = IOS.__int32
-                D.track_ID = IOS.__int32
-                D.reserved00 = IOS.__int32
-                D.duration = IOS.__int32
-            End If
+            D.creation_time = __time(D.version)
+            D.modification_time = __time(D.version)
+            D.track_ID = IOS.__int32
+            D.reserved00 = IOS.__int32
+            D.duration = __time(D.version)
             D.reserved01 = IOS.__int32
             D.reserved02 = IOS.__int32
             D.layer = IOS.__int16
@@ -125,19 +132,11 @@ Partial Public Class MP4
         Set(ByVal value As tkhd_record)
             IOS.__byte(CLng(SeekIndex)) = value.version
             IOS.__byte(3) = value.flags
-            If value.version = 1 Then
-                IOS.__int64 = CLng(value.creation_time)
-                IOS.__int64 = CLng(value.modification_time)
-                IOS.__int32 = value.track_ID
-                IOS.__int32 = value.reserved00
-                IOS.__int64 = CLng(value.duration)
-            Else
-                IOS.__int32 = CInt(value.creation_time)
-                IOS.__int32 = CInt(value.modification_time)
-                IOS.__int32 = value.track_ID
-                IOS.__int32 = value.reserved00
-                IOS.__int32 = CInt(value.duration)
-            End If
+            __time(value.version) = value.creation_time
+            __time(value.version) = value.modification_time
+            IOS.__int32 = value.track_ID
+            IOS.__int32 = value.reserved00
+            __time(value.version) = value.duration
             IOS.__int32 = value.reserved01
             IOS.__int32 = value.reserved02
             IOS.__int16 = value.layer
@@ -159,17 +158,10 @@ Partial Public Class MP4
 
             D.version = IOS.__byte(CLng(SeekIndex))
             D.flags = IOS.__byte(3)
-            If D.version = 1 Then
-                D.creation_time = IOS.__int64
-                D.modification_time = IOS.__int64
-                D.timescale = IOS.__int32
-                D.duration = IOS.__int64
-            Else
-                D.creation_time = IOS.__int32
-                D.modification_time = IOS.__int32
-                D.timescale = IOS.__int32
-                D.duration = IOS.__int32
-            End If
+            D.creation_time = __time(D.version)
+            D.modification_time = __time(D.version)
+            D.timescale = IOS.__int32
+            D.duration = __time(D.version)
             D.language = IOS.__int16
             D.pre_defined = IOS.__int16
 
@@ -178,17 +170,10 @@ Partial Public Class MP4
         Set(ByVal value As mdhd_record)
             IOS.__byte(CLng(SeekIndex)) = value.version
             IOS.__byte(3) = value.flags
-            If value.version = 1 Then
-                IOS.__int64 = CLng(value.creation_time)
-                IOS.__int64 = CLng(value.modification_time)
-                IOS.__int32 = value.timescale
-                IOS.__int64 = CLng(value.duration)
-            Else
-                IOS.__int32 = CInt(value.creation_time)
-                IOS.__int32 = CInt(value.modification_time)
-                IOS.__int32 = value.timescale
-                IOS.__int32 = CInt(value.duration)
-            End If
+            __time(value.version) = value.creation_time
+            __time(value.version) = value.modification_time
+            IOS.__int32 = value.timescale
+            __time(value.version) = value.duration
             IOS.__int16 = value.language
             IOS.__int16 = value.pre_defined
         End Set

@@ -25,9 +25,16 @@ Public Class Mp4teTests
         Return Main
     End Function
 
-    Private Shared Sub Drop(ByVal Main As frmMain, ByVal ParamArray Files() As String)
+    ''' <summary>
+    ''' Drops Files on Source, as a file manager would, through the form's own Handler.
+    ''' </summary>
+    Private Shared Sub DropOn(ByVal Target As Form, ByVal Handler As String, ByVal Source As Control, ByVal ParamArray Files() As String)
         Dim Data As New DataObject(DataFormats.FileDrop, Files)
-        CallPrivate(Main, "lvList_DragDrop", Main.lvList, New DragEventArgs(Data, 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
+        CallPrivate(Target, Handler, Source, New DragEventArgs(Data, 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
+    End Sub
+
+    Private Shared Sub Drop(ByVal Main As frmMain, ByVal ParamArray Files() As String)
+        DropOn(Main, "lvList_DragDrop", Main.lvList, Files)
     End Sub
 
     ''' <summary>
@@ -148,8 +155,7 @@ Public Class Mp4teTests
         OnDialog(Of frmTrackSelector)(Sub(Selector)
                      Selector.clbDefault.SetItemChecked(1, False)
                      ' A dropped subtitle is added once.
-                     Dim Data As New DataObject(DataFormats.FileDrop, New String() {Folder & "extra.srt", Folder & "extra.srt"})
-                     CallPrivate(Selector, "clbAddOn_DragDrop", Selector.clbAddon, New DragEventArgs(Data, 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
+                     DropOn(Selector, "clbAddOn_DragDrop", Selector.clbAddon, Folder & "extra.srt", Folder & "extra.srt")
                      Selector.clbAddon.SelectedIndex = 0
                      Selector.cbLanguage.SelectedIndex = Selector.cbLanguage.FindString("[spa]")
                      Selector.txtFont.Text = "Tahoma, 9pt"

@@ -188,6 +188,8 @@ End Sub
 #Region " Screen Process "
 
 Private Sub Message(ByVal Text As String, Optional ByVal ID As String = "system_log")
+    ' The tools call back from their reader threads: the call is handed over to this form's thread.
+    If InvokeRequired Then Invoke(New MethodInvoker(Sub() Message(Text, ID))) : Exit Sub
     Dim ITEM As String
     Dim CMD(), VALUES(), LIST() As String
     Dim INDEX, IDX As Integer
@@ -271,6 +273,7 @@ Private Sub Message(ByVal Text As String, Optional ByVal ID As String = "system_
     Application.DoEvents()
 End Sub
 Private Sub EventProcess()
+    If InvokeRequired Then Invoke(New MethodInvoker(AddressOf EventProcess)) : Exit Sub
     If FORM_PROCESS IsNot Nothing Then
         FORM_PROCESS.Refresh()
     End If
@@ -736,8 +739,8 @@ Private Sub STAGE_ALL_RUNNING()
     Dim CONDITION, CONDITION_DEMUXING As Boolean
     Dim AUDIO_INDEX As Integer
 
-    ' Turns off the WinForms cross-thread check for the whole application. Tool callbacks then
-    ' write to frmProcess without an InvalidOperationException, whatever thread they come from.
+    ' Turns off the WinForms cross-thread check for the whole application. Tool callbacks reach
+    ' frmProcess through Message and EventProcess, which run them on this form's thread.
     Control.CheckForIllegalCrossThreadCalls = False
     FORM_PROCESS = New frmProcess
 

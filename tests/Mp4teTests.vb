@@ -46,7 +46,13 @@ Public Class Mp4teTests
                                   For Each Dialog As Form In Application.OpenForms
                                       If Dialog.Modal AndAlso TypeOf Dialog Is T Then
                                           Tick.Stop()
-                                          Answer(CType(Dialog, T))
+                                          Try
+                                              Answer(CType(Dialog, T))
+                                          Catch
+                                              ' A failed check inside the dialog closes it, so the test fails instead of hanging.
+                                              Dialog.Close()
+                                              Throw
+                                          End Try
                                           Exit For
                                       End If
                                   Next

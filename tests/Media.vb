@@ -37,9 +37,9 @@ Friend Module Media
         Return Make(Filename, "-c:v mpeg4 -vtag XVID -bf 0 " & Audio)
     End Function
 
-    Friend Function MakeH264Mp4(ByVal Filename As String, Optional ByVal Subtitle As String = "") As String
-        If Subtitle = "" Then Return Make(Filename, "-c:v libx264 -profile:v baseline -pix_fmt yuv420p -c:a aac")
-        Return Make(Filename, "-i """ & Subtitle & """ -map 0 -map 1 -map 2 -c:v libx264 -profile:v baseline -pix_fmt yuv420p -c:a aac -c:s mov_text -metadata:s:s:0 language=kor")
+    Friend Function MakeH264Mp4(ByVal Filename As String, Optional ByVal Subtitle As String = "", Optional ByVal Profile As String = "baseline") As String
+        If Subtitle = "" Then Return Make(Filename, "-c:v libx264 -profile:v " & Profile & " -pix_fmt yuv420p -c:a aac")
+        Return Make(Filename, "-i """ & Subtitle & """ -map 0 -map 1 -map 2 -c:v libx264 -profile:v " & Profile & " -pix_fmt yuv420p -c:a aac -c:s mov_text -metadata:s:s:0 language=kor")
     End Function
 
     Friend Function WriteSrt(ByVal Filename As String) As String

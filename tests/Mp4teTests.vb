@@ -111,26 +111,26 @@ Public Class Mp4teTests
     <Fact>
     Public Sub DroppedVideosShowTheirRowsWithTheSubtitlesBesideThem()
         Dim Folder As String = NewFolder("drop")
-        MakeXvidAvi(Folder & "movie.avi", "-c:a libmp3lame")
-        WriteSrt(Folder & "movie.srt")
-        WriteSrt(Folder & "movie [eng].srt")
-        WriteSmi(Folder & "movie [kor].smi")
-        WriteSmi(Folder & "movie.smi")
+        MakeXvidAvi(Folder & "café.avi", "-c:a libmp3lame")
+        WriteSrt(Folder & "café.srt")
+        WriteSrt(Folder & "café [eng].srt")
+        WriteSmi(Folder & "café [kor].smi")
+        WriteSmi(Folder & "café.smi")
         MakeXvidAvi(Folder & "silent.avi", "-an")
         File.WriteAllText(Folder & "other.mkv", "")
 
         Dim Main As frmMain = Start()
-        Drop(Main, Folder & "movie.avi", Folder & "silent.avi", Folder & "other.mkv", Folder & "movie.avi")
+        Drop(Main, Folder & "café.avi", Folder & "silent.avi", Folder & "other.mkv", Folder & "café.avi")
 
         Assert.Equal(2, Main.lvList.Items.Count)
-        Assert.Equal("movie.avi (320x240,XVID)", Main.lvList.Items(0).Text)
+        Assert.Equal("café.avi (320x240,XVID)", Main.lvList.Items(0).Text)
         Assert.Equal("1 track(s)", Main.lvList.Items(0).SubItems(1).Text)
         Assert.StartsWith("3 track(s) ", Main.lvList.Items(0).SubItems(2).Text)
         Assert.Equal("NO AUDIO", Main.lvList.Items(1).SubItems(1).Text)
         Assert.Equal("NO SUBTITLE", Main.lvList.Items(1).SubItems(2).Text)
         Dim Titles() As TITLE_RECORD = Lists(Main)(0).TITLE
-        ' movie.smi stands behind movie.srt, which has the same name.
-        Assert.Equal({"movie.srt", "movie [eng].srt", "movie [kor].smi"}, Titles.Select(Function(T) Path.GetFileName(T.Filename.Replace("\", "/"))).ToArray)
+        ' café.smi stands behind café.srt, which has the same name.
+        Assert.Equal({"café.srt", "café [eng].srt", "café [kor].smi"}, Titles.Select(Function(T) Path.GetFileName(T.Filename.Replace("\", "/"))).ToArray)
         Assert.Equal({"und", "eng", "kor"}, Titles.Select(Function(T) T.Language).ToArray)
         Assert.True(File.Exists(Titles(2).Filename))
         Main.Close()
@@ -160,8 +160,8 @@ Public Class Mp4teTests
 
         OnDialog(Of frmTrackSelector)(Sub(Selector)
                      Selector.clbDefault.SetItemChecked(1, False)
-                     ' A dropped subtitle is added once.
-                     DropOn(Selector, "clbAddOn_DragDrop", Selector.clbAddon, Folder & "extra.srt", Folder & "extra.srt")
+                     ' A dropped subtitle is added once, and the one already attached is not added again.
+                     DropOn(Selector, "clbAddOn_DragDrop", Selector.clbAddon, Folder & "extra.srt", Folder & "extra.srt", Folder & "movie.srt")
                      Selector.clbAddon.SelectedIndex = 0
                      Selector.cbLanguage.SelectedIndex = Selector.cbLanguage.FindString("[spa]")
                      Selector.txtFont.Text = "Tahoma, 9pt"
@@ -254,7 +254,8 @@ Public Class Mp4teTests
     <Fact>
     Public Sub BatchWithForcedTranscodingEncodesAnMp4()
         Dim Folder As String = NewFolder("transcode")
-        Make(Folder & "main.mp4", "-c:v libx264 -profile:v main -pix_fmt yuv420p -c:a aac")
+        ' The MP4 holds a subtitle track of its own (kor), and an .srt stands beside it.
+        MakeH264Mp4(Folder & "main.mp4", WriteSrt(Folder & "own.srt"), "main")
         WriteSrt(Folder & "main [eng].srt")
 
         Dim Main As frmMain = Start()
@@ -271,7 +272,7 @@ Public Class Mp4teTests
         Assert.Equal(480, Made.VIDEO.Width)
         Assert.Equal(320, Made.VIDEO.Height)
         Assert.Equal("mp4a", Made.AUDIO(0).Format)
-        AssertSubtitlesMarked(Folder & "_main.MP4", "eng")
+        AssertSubtitlesMarked(Folder & "_main.MP4", "kor", "eng")
         Main.Close()
         OPTION_Default()
     End Sub

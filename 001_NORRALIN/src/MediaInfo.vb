@@ -258,7 +258,8 @@ Public Class MediaInfo
         FileName = FileName.Trim
         If FileName <> "" Then
             __CLOSE()
-            varOpened = MediaInfo_Open(varHandle, FileName)
+            ' The ByRef argument gets a copy, so the name is kept as it was given.
+            varOpened = MediaInfo_Open(varHandle, (FileName))
             ' Only a return of 1 from MediaInfo_Open counts as opened. The name is kept only on
             ' success.
             If __ISOPENED() = True Then

@@ -395,6 +395,8 @@ Private Function STAGE_001_SUBTITLE(ByVal RECORD As TRACK_LIST_RECORD) As Boolea
                             Message("ERROR : Can not open '" & RECORD.TITLE(INDEX).Filename & "'")
                             Return False
                         End If
+                    Case ".mp4", ".m4v"
+                        ' An MP4's own subtitle track is added from the MP4 as it is.
                     Case Else
                         Message("ERROR : Unknown format '" & RECORD.TITLE(INDEX).Filename & "'")
                         Return False

@@ -177,9 +177,9 @@ Public Class frmTrackSelector
         Dim RecTitle As NORRALIN.TITLE_RECORD
         If varTrack.TITLE IsNot Nothing Then
             For i As Integer = 0 To varTrack.TITLE.Length - 1
-                ' A file already in the list, compared without case, is refused, and the caller
-                ' then skips rebuilding the list.
-                If Filename.ToLower = varTrack.TITLE(i).Filename.ToLower Then
+                ' A file already in the list, its full path compared without case, is refused, and
+                ' the caller then skips rebuilding the list.
+                If IO.Path.GetFullPath(Filename).ToLower = IO.Path.GetFullPath(varTrack.TITLE(i).Filename).ToLower Then
                     Return False
                 End If
             Next

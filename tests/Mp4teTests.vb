@@ -224,7 +224,7 @@ Public Class Mp4teTests
         WriteSmi(Folder & "movie [kor].smi")
         MakeXvidAvi(Folder & "silent.avi", "-an")
         WriteSrt(Folder & "silent [eng].srt")
-        Make(Folder & "main.mp4", "-c:v libx264 -profile:v main -pix_fmt yuv420p -c:a aac")
+        MakeH264Mp4(Folder & "main.mp4", Profile:="main")
         WriteSrt(Folder & "main.srt")
 
         Dim Main As frmMain = Start()

@@ -411,6 +411,8 @@ Public Class AVI
         End If
 
         Dim List() As ID_RECORD = __get_id_list(SeekIndex, Length, ParentName)
+        ' A RIFF or LIST with no child records keeps its LIST Nothing.
+        If List Is Nothing Then Return Nothing
 
         For i As Integer = 0 To List.Length - 1
             Select Case List(i).ID
@@ -475,8 +477,9 @@ Public Class AVI
                 End If
 
             Catch ex As Exception
-                ' Any parse failure shows a message box instead of reaching the caller, and the
-                ' file is closed either way.
+                ' Any parse failure shows a message box instead of reaching the caller, leaves no
+                ' tracks, so IsVALID is False, and the file is closed either way.
+                TRACKS = Nothing
                 MsgBox("Unkown error occured while loading '" & Filename & "'", MsgBoxStyle.OkOnly, "Error")
             Finally
                 IOS.__fileclose()
@@ -490,6 +493,7 @@ Public Class AVI
     Private Function __find(ByVal SUB_LIST() As ID_RECORD, ByVal ID() As String, ByVal ID_Index As Int32) As Object()
 
         Dim RET() As Object = Nothing
+        If SUB_LIST Is Nothing Then Return Nothing
         For i As Integer = 0 To SUB_LIST.Length - 1
 
             Dim strID As String = SUB_LIST(i).ID
@@ -592,8 +596,8 @@ Public Class AVI
 
         Set(value As TRACK_RECORD)
 
-            ' Indexes past the end are ignored.
-            If TrackID < TRACKS.Length Then
+            ' Indexes past the end, or any index when no file was loaded, are ignored.
+            If Not TRACKS Is Nothing AndAlso TrackID < TRACKS.Length Then
                 TRACKS(TrackID) = value
             End If
 

@@ -54,9 +54,11 @@ Partial Public Class FILEIO
         If Filename = "" Then Return False
         Filename = Path.GetDirectoryName(Path.GetFullPath(Filename)) & "\" & Path.GetFileName(Filename)
         ' Collapses the doubled separator left when the directory is a root: "C:\" & "\" & "a.bin"
-        ' becomes "C:\a.bin".
-        Filename = Filename.Replace("\\", "\")
+        ' becomes "C:\a.bin". The first character is kept apart, so a share's leading "\\" stays.
+        Filename = Filename.Substring(0, 1) & Filename.Substring(1).Replace("\\", "\")
         If (System.IO.File.Exists(Filename)) Then
+            ' A file still open here, such as the last one reopened, is closed first.
+            If Not varFS Is Nothing Then __fileclose()
             varFS = New FileStream(Filename, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, varBufferSize)
             varBR = New BinaryReader(varFS)
             varBW = New BinaryWriter(varFS)

@@ -83,8 +83,6 @@ Public Class MENCODER
         ' With an empty executable nothing is started and varDone stays False, so __wait returns
         ' only at its time limit.
         If __executable.Trim = String.Empty Then Exit Sub
-        varStop = False
-        varDone = False
         ServerMessage("PROCESS START : " & Now.ToLongTimeString)
         ServerMessage("Executable : " & __executable)
         ServerMessage("Arguments  : " & varArguments)
@@ -100,15 +98,25 @@ Public Class MENCODER
         End With
         Dim varDosExec As New Process
         varDosExec.StartInfo = varDosArgs
-        varDosExec.Start()
+        Try
+            varDosExec.Start()
+        Catch ex As Exception
+            ' An encoder that can not be started ends the run at once.
+            ServerMessage("ERROR : " & ex.Message)
+            varDone = True
+            Exit Sub
+        End Try
 
         ' The stop flag is only checked between lines. ReadLine blocks, so a stop request takes
-        ' effect after the encoder's next output line.
-        While ((varDosExec.HasExited = False) And (varStop = False))
+        ' effect after the encoder's next output line. Every line is read until the output ends.
+        While ((varDosExec.StandardOutput.EndOfStream = False) And (varStop = False))
             ServerMessage(varDosExec.StandardOutput.ReadLine)
             ' DOEVENTS is invoked on this worker thread, not on the caller's thread.
             If DOEVENTS IsNot Nothing Then DOEVENTS()
         End While
+        ' A stop request ends the encoder too.
+        If varStop AndAlso Not varDosExec.HasExited Then varDosExec.Kill()
+        varDosExec.Close()
         ServerMessage("PROCESS DONE : " & Now.ToLongTimeString)
         ' varDone is set only here, after the read loop ends.
         varDone = True
@@ -245,8 +253,8 @@ Public Class MENCODER
                     varNewVal &= IIf(varVideoGlobalHeader = True, ":vglobal=1", "")
                     varNewVal &= IIf(varVideoCABAC = True, ":vglobal=1", "")
                     varVideoOption_1_of_1 = varNewVal
-                    varVideoOption_1_of_2 = varNewVal & ":turbo"
-                    varVideoOption_2_of_2 = varNewVal
+                    varVideoOption_1_of_2 = varNewVal & ":vpass=1:turbo"
+                    varVideoOption_2_of_2 = varNewVal & ":vpass=2"
                 End If
         End Select
         varNewVal = ""
@@ -268,7 +276,7 @@ Public Class MENCODER
             (varVideoSize.Height = 0) Or (varVideoSize.Width = 0)) Then Exit Sub
 
         If ((varVideoSize.Width = varVideoSize.NewWidth) And _
-            (varVideoSize.Height <> varVideoSize.NewHeight)) Then Exit Sub
+            (varVideoSize.Height = varVideoSize.NewHeight)) Then Exit Sub
 
         ' Crop the source to the target aspect ratio around the centre (-1:-1), then scale. For
         ' example, 1920x1080 to 640x480 gives DSTR 1.333, SrcR 1.778, so the width becomes
@@ -453,7 +461,7 @@ Public Class MENCODER
             Case AUDIO_CODEC.MP3
                 'mencoder foo.avi -o bar.avi -oac mp3lame -lameopts cbr:br=80:vol=3:mode=0
                 varNewVal = " -oac mp3lame -lameopts "
-                varNewVal &= varAudioCodec.ToString.ToLower
+                varNewVal &= varAudioEncode.ToString.ToLower
                 varNewVal &= ":br=" & varAudioBitRate.ToString
                 ' AUTO adds no mode option, leaving the choice to the encoder.
                 Select Case varAudioMode
@@ -474,7 +482,7 @@ Public Class MENCODER
                 varNewVal &= ":abitrate=" & varAudioBitRate.ToString
                 varAudioOption = varNewVal & " -channels 2"
         End Select
-        varAudioOption &= " -af volnorm"
+        If varAudioNormalize Then varAudioOption &= " -af volnorm"
         varAudioOption &= " -srate " & varAudioSampleRate.ToString
 
     End Sub
@@ -609,7 +617,7 @@ Public Class MENCODER
         __arguments_add = varAudioOption
         __arguments_add = varMediaOption
         Server_Start()
-        If Wait = False Then Return False
+        If Wait = False Then Return True
         Return __wait()
     End Function
     ''' <summary>
@@ -630,12 +638,12 @@ Public Class MENCODER
         Return __wait(Delay)
     End Function
     ''' <summary>
-    ''' With Wait, pass 2 starts only after pass 1 has reported done. If pass 1 returns False, the
-    ''' result stays at the default False.
+    ''' Pass 2 starts only after pass 1 has reported done, so pass 1 is always waited for; Wait
+    ''' applies to pass 2. If pass 1 returns False, the result stays at the default False.
     ''' </summary>
     Public Function __transcoding(ByVal RECORD As TRACK_LIST_RECORD, Optional ByVal Wait As Boolean = False) As Boolean
         If VarVideoTwoPass Then
-            If __transcoding_1_of_2(RECORD, Wait) Then
+            If __transcoding_1_of_2(RECORD, True) Then
                 __transcoding = __transcoding_2_of_2(RECORD, Wait)
             End If
         Else

@@ -71,6 +71,9 @@ Partial Public Class MP4
                     Result.DATA = __hdlr(Result.Index + 8)
                 Case "stsd"
                     Result.DATA = __stsd(Result.Index + 8)
+                Case "stsz"
+                    ' Only the sample count, after version, flags and sample_size.
+                    Result.DATA = IOS.__int32(Result.Index + 16)
             End Select
         End If
 

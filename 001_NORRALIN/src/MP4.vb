@@ -11,6 +11,7 @@ Partial Public Class MP4
         Dim mdhd As ID_RECORD
         Dim hdlr As ID_RECORD
         Dim stsd As ID_RECORD
+        Dim stsz As ID_RECORD
     End Structure
 
     Structure dref_sub_record
@@ -251,10 +252,11 @@ Partial Public Class MP4
     End Function
 
     Private Function __ToInt32(ByVal value As DateTime) As Integer
-        Dim Ticks As Long = value.ToBinary
+        Dim Ticks As Long = value.Ticks
         Dim BaseDate As DateTime = New DateTime(1904, 1, 1, 0, 0, 0)
 
-        Return BitConverter.ToInt32(BitConverter.GetBytes((Ticks - BaseDate.ToBinary) \ 10000), 0)
+        ' Seconds since 1904, kept as the unsigned 32 bits that __ToDate reads back.
+        Return BitConverter.ToInt32(BitConverter.GetBytes((Ticks - BaseDate.Ticks) \ TimeSpan.TicksPerSecond), 0)
     End Function
 
     Private Function __ToInt32(ByVal value As Object) As Integer
@@ -264,10 +266,10 @@ Partial Public Class MP4
 
     End Function
     Private Function __ToInt64(ByVal data As DateTime) As Long
-        Dim Ticks As Long = data.ToBinary
+        Dim Ticks As Long = data.Ticks
         Dim BaseDate As DateTime = New DateTime(1904, 1, 1, 0, 0, 0)
 
-        Return BitConverter.ToInt64(BitConverter.GetBytes((Ticks - BaseDate.ToBinary) \ 10000), 0)
+        Return BitConverter.ToInt64(BitConverter.GetBytes((Ticks - BaseDate.Ticks) \ TimeSpan.TicksPerSecond), 0)
     End Function
 
     Private Function __ToInt64(ByVal value As Object) As Long
@@ -443,28 +445,34 @@ Partial Public Class MP4
         Dim mdhd() As ID_RECORD
         Dim hdlr() As ID_RECORD
         Dim stsd() As ID_RECORD
+        Dim stsz() As ID_RECORD
 
         If IOS.__fileopen(filename) Then
-            FILE.ATOMS = __get_id_list_all(0, IOS.__filelength, "")
+            Try
+                FILE.ATOMS = __get_id_list_all(0, IOS.__filelength, "")
 
-            If FILE.ATOMS IsNot Nothing Then
-                tkhd = FIND("moov/trak/tkhd")
-                mdhd = FIND("moov/trak/mdia/mdhd")
-                hdlr = FIND("moov/trak/mdia/hdlr")
-                stsd = FIND("moov/trak/mdia/minf/stbl/stsd")
+                If FILE.ATOMS IsNot Nothing Then
+                    tkhd = FIND("moov/trak/tkhd")
+                    mdhd = FIND("moov/trak/mdia/mdhd")
+                    hdlr = FIND("moov/trak/mdia/hdlr")
+                    stsd = FIND("moov/trak/mdia/minf/stbl/stsd")
+                    stsz = FIND("moov/trak/mdia/minf/stbl/stsz")
 
-                If tkhd IsNot Nothing Then
-                    ReDim TRACKS(tkhd.Length - 1)
-                    For I As Integer = 0 To tkhd.Length - 1
-                        TRACKS(I).tkhd = tkhd(I)
-                        TRACKS(I).mdhd = mdhd(I)
-                        TRACKS(I).hdlr = hdlr(I)
-                        TRACKS(I).stsd = stsd(I)
+                    If tkhd IsNot Nothing Then
+                        ReDim TRACKS(tkhd.Length - 1)
+                        For I As Integer = 0 To tkhd.Length - 1
+                            TRACKS(I).tkhd = tkhd(I)
+                            TRACKS(I).mdhd = mdhd(I)
+                            TRACKS(I).hdlr = hdlr(I)
+                            TRACKS(I).stsd = stsd(I)
+                            If stsz IsNot Nothing AndAlso I < stsz.Length Then TRACKS(I).stsz = stsz(I)
 
-                    Next
+                        Next
+                    End If
                 End If
-            End If
-            IOS.__fileclose()
+            Finally
+                IOS.__fileclose()
+            End Try
         End If
     End Sub
 
@@ -586,12 +594,13 @@ Partial Public Class MP4
                                 Me.__mdhd(value.mdhd.Index + 8) = CType(value.mdhd.DATA, mdhd_record)
                                 Me.__hdlr(value.hdlr.Index + 8) = CType(value.hdlr.DATA, hdlr_record)
                                 Me.__stsd(value.stsd.Index + 8) = CType(value.stsd.DATA, stsd_record)
+                                ' The record in memory changes only once the file holds it.
+                                TRACKS(I) = value
 
                             Catch ex As Exception
                                 Err.Raise(-101, "MP4", "Can not save file '" & IOS.__filename & "'")
                             Finally
                                 IOS.__fileclose()
-                                TRACKS(I) = value
 
                             End Try
                         End If
@@ -627,7 +636,8 @@ Partial Public Class MP4
                     Result.VIDEO.Flags = TKHD.flags
                     Result.VIDEO.Width = TKHD.width \ 65536
                     Result.VIDEO.Height = TKHD.height \ 65536
-                    Result.VIDEO.FPS = MDHD.timescale
+                    ' Samples (frames) per second of media time.
+                    If MDHD.duration <> 0 Then Result.VIDEO.FPS = CSng(TRACKS(I).stsz.DATA) * MDHD.timescale / MDHD.duration
                     Result.VIDEO.Language = __ToLanguage(MDHD.language)
                     Result.VIDEO.Length = Length
                     Result.VIDEO.Format = STSD.entries(0).data_format

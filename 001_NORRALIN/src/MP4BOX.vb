@@ -22,8 +22,6 @@ Public Class MP4BOX
     Private Sub Server()
 
         If __executable.Trim = String.Empty Then Exit Sub
-        varStop = False
-        varDone = False
 
         Me.ServerMessage("PROCESS START : " & Now.ToLongTimeString, "mp4box")
         Me.ServerMessage("Executable : " & __executable, "mp4box")
@@ -41,15 +39,24 @@ Public Class MP4BOX
 
         Dim LnchPs As New Process
         LnchPs.StartInfo = LnchPsInfo
-        LnchPs.Start()
-        ' Runs until the tool exits or a stop is asked for through __done. Only standard output is
-        ' redirected, so only its lines reach the STDOUT callback.
-        While (Not LnchPs.HasExited) And Not (varStop)
+        Try
+            LnchPs.Start()
+        Catch ex As Exception
+            ' A tool that can not be started ends the job at once.
+            ServerMessage("ERROR : " & ex.Message, "mp4box")
+            varDone = True
+            Exit Sub
+        End Try
+        ' Runs until the tool's output ends or a stop is asked for through __done. Only standard
+        ' output is redirected, so only its lines reach the STDOUT callback.
+        While (Not LnchPs.StandardOutput.EndOfStream) And Not (varStop)
             ' ReadLine blocks until a line arrives, and the callbacks run on the worker thread,
             ' not the caller's.
             ServerMessage(LnchPs.StandardOutput.ReadLine, "mp4box")
             If DOEVENTS IsNot Nothing Then DOEVENTS.Invoke()
         End While
+        If varStop AndAlso Not LnchPs.HasExited Then LnchPs.Kill()
+        LnchPs.Close()
 
         Me.ServerMessage("PROCESS DONE : " & Now.ToLongTimeString, "mp4box")
         ' Set only after the loop ends, and __wait polls this flag.
@@ -97,8 +104,8 @@ Public Class MP4BOX
             Return varDone
         End Get
         Set(ByVal value As Boolean)
-            ' Any assignment, True or False, sets the stop flag and the value is ignored. It only
-            ' ends the read loop in Server; nothing here ends the external process.
+            ' Any assignment, True or False, sets the stop flag and the value is ignored. It ends
+            ' the read loop in Server, which then ends the external process.
             varStop = True
         End Set
     End Property
@@ -230,7 +237,7 @@ Public Class MP4BOX
             __arguments = IIf(__opt_ipod = True, " -ipod ", " ")
 
             ' The output filename goes in before the tracks and without -new, unlike in __muxing.
-            __arguments_add = Me.varOutputFilename
+            __arguments_add = Chr(34) & Me.varOutputFilename & Chr(34)
 
             For I As Integer = 0 To RECORD.Length - 1
 

@@ -157,7 +157,7 @@ Public Class MediaInfo
         result.FontSize = 12
 
         result.TrackID = "0" & __find(value, nameofgroup, "ID")
-        result.Length = Val("0" & __find(value, "Key", "Duration"))
+        result.Length = Val("0" & __find(value, nameofgroup, "Duration"))
         result.Format = __find(value, nameofgroup, "Codec ID")
         result.Profile = __find(value, nameofgroup, "Codec/Info")
 
@@ -215,7 +215,7 @@ Public Class MediaInfo
         Inform_Get           'Information (text)
         Complete             'Information (text)
         Complete_Get         'Information (text)
-        Lagunage
+        Language
         Language_Get         'The actual language file in memory
         Language_Update      'Update (parse) the actual language file in memory
         Internet

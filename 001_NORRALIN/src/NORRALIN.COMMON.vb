@@ -208,7 +208,7 @@ Public Class COMMON
             Case "MP4S"
                 Return REASON_TO_CONVERT.MPEG4_NotSupprtedByMP4BOX
 
-            Case "MPG1", "MPG2", "MPG4", "MP42", "MP43", "WMV1", "WMV2"
+            Case "MPG4", "MP42", "MP43"
                 Return REASON_TO_CONVERT.MPEG4_NonStandadCodec
 
             Case "DIV3", "DIV4"

@@ -4,8 +4,7 @@
 ''' </summary>
 Public Class FFMPEG
     ''' <summary>
-    ''' Invoked on the worker thread, so a UI handler must marshal itself. Text can be Nothing when
-    ''' stderr ends.
+    ''' Invoked on the worker thread, so a UI handler must marshal itself.
     ''' </summary>
     Public Delegate Sub __STDOUT(ByVal Text As String, ByVal ID As String)
     Dim STDOUT As __STDOUT = Nothing
@@ -33,15 +32,17 @@ Public Class FFMPEG
         Return value.Replace("""", "")
     End Function
 
-    Private Sub Server()
+    ''' <summary>
+    ''' Arguments are the ones given when this run was started, so a later call can not change them.
+    ''' </summary>
+    Private Sub Server(ByVal Arguments As Object)
         ''' Check Executable
         If __Executable.Trim = String.Empty Then Exit Sub
         ''' Start Process
-        varStop = False : varDone = False
         ServerMessage("PROCESS START : " & Now.ToLongTimeString)
         ServerMessage("Executable : " & __Executable)
-        ServerMessage("Arguments  : " & varArguments)
-        Dim varStartInfo As New ProcessStartInfo(__Executable, varArguments)
+        ServerMessage("Arguments  : " & Arguments)
+        Dim varStartInfo As New ProcessStartInfo(__Executable, Arguments)
         varStartInfo.CreateNoWindow = True
         varStartInfo.UseShellExecute = False
         varStartInfo.RedirectStandardInput = False
@@ -51,17 +52,26 @@ Public Class FFMPEG
         varStartInfo.RedirectStandardError = True
         Dim varProcess As Process = New Process()
         varProcess.StartInfo = varStartInfo
-        varProcess.Start()
+        Try
+            varProcess.Start()
+        Catch ex As Exception
+            ' A tool that can not be started ends the run at once.
+            ServerMessage("ERROR : " & ex.Message)
+            varDone = True
+            Exit Sub
+        End Try
 
         ''' Flush Input Buffer
         Dim varReader As IO.StreamReader = varProcess.StandardError
 
         ' ReadLine blocks until a line arrives, so a stop request takes effect only after the next
-        ' line. The process itself is not killed.
-        Do Until varProcess.HasExited Or varStop = True
+        ' line; it then ends the process. Every line is read until stderr ends.
+        Do Until varReader.EndOfStream Or varStop = True
             ServerMessage(varProcess.StandardError.ReadLine)
             If DOEVENTS IsNot Nothing Then DOEVENTS.Invoke()
         Loop
+        If varStop AndAlso Not varProcess.HasExited Then varProcess.Kill()
+        varProcess.Close()
         ServerMessage("PROCESS DONE : " & Now.ToLongTimeString)
         varDone = True
     End Sub
@@ -73,7 +83,7 @@ Public Class FFMPEG
         varDone = False
         varStop = False
         FFMPEG_THREAD = New Threading.Thread(AddressOf Server)
-        FFMPEG_THREAD.Start()
+        FFMPEG_THREAD.Start(varArguments)
     End Sub
 
     Public Property __Executable() As String

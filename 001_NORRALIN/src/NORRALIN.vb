@@ -56,7 +56,7 @@ Public Class SUBTITLE
         Dim checker As UTF8
 
         If IO.File.Exists(filename) = False Then Return FILE_FORMAT.FILE_NOT_FOUND
-        fp = New IO.FileStream(filename, IO.FileMode.Open)
+        fp = New IO.FileStream(filename, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
         ReDim buffer(0 To fp.Length - 1)
         ' The whole file is read into memory. A short read reports INVALID, which __file_load
         ' treats like a missing file and returns Nothing.
@@ -243,9 +243,10 @@ Public Class SUBTITLE
             ElseIf buff(i).ToUpper.StartsWith("<P") Then
                 If SMI(k).TEXT <> "" Then k += 1
                 ms = buff(i).Replace(" ", "").ToUpper
-                ms = Mid(ms, InStr(ms, "CLASS=") + 6)
-                ' Drops the last character, the ">" that closes the tag.
-                SMI(k).LCode = Mid(ms, 1, ms.Length - 1)
+                p = InStr(ms, "CLASS=")
+                ' Drops the last character, the ">" that closes the tag. A P tag with no class
+                ' leaves the code empty.
+                If p > 0 Then SMI(k).LCode = Mid(ms, p + 6, ms.Length - p - 6)
             ElseIf buff(i).ToUpper.StartsWith("<BR") Then
                 SMI(k).TEXT &= "<BR>"
             ElseIf buff(i).ToUpper.StartsWith("<") Then
@@ -253,10 +254,14 @@ Public Class SUBTITLE
                 SMI(k).TEXT &= buff(i)
             End If
         Next
-        ' Record k is kept only to be overwritten as a blank end marker one second after record
-        ' k-1, so the last real caption always gets an end time.
+        ' Record k ends the list as a blank end marker: a SYNC with no text keeps its own time, and
+        ' after a last record with text a marker is added one second after it, so the last real
+        ' caption always gets an end time.
+        If SMI(k).TEXT <> "" Then
+            k += 1
+            SMI(k).BTime = SMI(k - 1).BTime + 1000
+        End If
         ReDim Preserve SMI(0 To k)
-        SMI(k).BTime = SMI(k - 1).BTime + 1000
         SMI(k).TEXT = "&nbsp;"
 
         q = 0
@@ -313,6 +318,7 @@ Public Class SUBTITLE
         Dim records() As SMI_SUB_TITLE_RECORD = Nothing
 
         buff = __file_load(SRTFilename)
+        If buff Is Nothing Then Return False
         k = 0
         ' Up to nine blank lines may come before an entry. More than that makes the load fail.
         For i = 0 To buff.Length - 1
@@ -325,7 +331,8 @@ Public Class SUBTITLE
             Loop
             If p > 9 Then Return False
             i += p
-            If i > buff.Length - 1 Then Exit For
+            ' An index line needs a time line after it.
+            If i >= buff.Length - 1 Then Exit For
             ' The index line must be numeric, or CInt throws. Its value is not kept.
             p = CInt(buff(i + 0).Trim)
             temp = buff(i + 1).Trim
@@ -361,7 +368,8 @@ Public Class SUBTITLE
             End If
         Next
 
-        SMI = __optimize(records)
+        ' A file with no entries leaves no captions.
+        If records Is Nothing Then SMI = Nothing Else SMI = __optimize(records)
         Return True
     End Function
 

@@ -32,10 +32,11 @@ Public Class COMMON
         Dim br As New BinaryReader(r.BaseStream)
 
 
-        While p.HasExited = False
+        ' Every line is read until the output ends.
+        While Not r.EndOfStream
             Application.DoEvents()
             ' Stops reading only; the external process is not ended here.
-            If StopProcess Then Exit Sub
+            If StopProcess Then Exit While
 
             If psi.RedirectStandardOutput Then
                 ' Runs on the background thread, so a callback that touches controls must
@@ -43,6 +44,7 @@ Public Class COMMON
                 If STDOUT IsNot Nothing Then STDOUT(r.ReadLine)
             End If
         End While
+        p.Close()
 
 
     End Sub

@@ -98,7 +98,7 @@ Private Sub txtOutputFolder_Click(ByVal sender As Object, ByVal e As EventArgs) 
     If Not txtOutputFolder.Text.EndsWith("\") Then txtOutputFolder.Text &= "\"
 End Sub
 Private Sub txtWorkingFolder_Click(ByVal sender As Object, ByVal e As EventArgs) Handles txtWorkingFolder.Click
-    fbd.SelectedPath = txtOutputFolder.Text
+    fbd.SelectedPath = txtWorkingFolder.Text
     fbd.ShowNewFolderButton = True
     If fbd.ShowDialog() = Windows.Forms.DialogResult.OK Then txtWorkingFolder.Text = fbd.SelectedPath
     If Not txtWorkingFolder.Text.StartsWith("{") Then If Not txtWorkingFolder.Text.EndsWith("\") Then txtWorkingFolder.Text &= "\"
@@ -144,13 +144,15 @@ Private Sub lvList_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles 
     Call ListScreenAdjust()
 End Sub
 Private Sub ClearAllToolStripMenuItem_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearAllToolStripMenuItem.Click
+    ' The list stays as it is while a batch runs through it.
+    If FORM_PROCESS IsNot Nothing Then Exit Sub
     lvList.Items.Clear()
     LISTS = Nothing
 End Sub
 Private Sub ClearSelectedItemsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearSelectedItemsToolStripMenuItem.Click
     Dim INDEX As Integer
 
-    If lvList.SelectedItems.Count <= 0 Then Exit Sub
+    If lvList.SelectedItems.Count <= 0 Or FORM_PROCESS IsNot Nothing Then Exit Sub
 
     If LISTS.Length = 0 And lvList.SelectedIndices(0) = 0 Then
         LISTS = Nothing
@@ -241,8 +243,11 @@ Private Sub Message(ByVal Text As String, Optional ByVal ID As String = "system_
                                 ' The last token is expected to look like "(12/100)", which gives
                                 ' value 12 and maximum 100.
                                 VALUES = LIST(LIST.Length - 1).Replace("(", "").Replace(")", "").Split("/")
-                                FORM_PROCESS.__maximum = Val(VALUES(1))
-                                FORM_PROCESS.__value = Val(VALUES(0))
+                                ' A last token with no "/" carries no progress.
+                                If VALUES.Length > 1 Then
+                                    FORM_PROCESS.__maximum = Val(VALUES(1))
+                                    FORM_PROCESS.__value = Val(VALUES(0))
+                                End If
                             End If
                         End If
                     End If
@@ -479,6 +484,8 @@ Private Function STAGE_001_TRANSCODING(ByVal RECORD As TRACK_LIST_RECORD) As Boo
         Case AudioBitRate._Automatic
             ' CHECK IF AUDIO RATE > 160K = 160K 
             '       IF AUDIO RATE < 160K = SELECT ORIGINAL
+            ' With no audio track the encoder keeps its own bit rate.
+            If RECORD.AUDIO Is Nothing Then Exit Select
             If RECORD.AUDIO(0).BitRate > 160000 Then
                 MENCODER.__opt_audio_bitrate = 160
             Else
@@ -734,7 +741,8 @@ Private Function STAGE_004_RENAME(ByVal RECORD As TRACK_LIST_RECORD) As Boolean
 End Function
 Private Sub STAGE_ALL_RUNNING()
 
-    If LISTS Is Nothing Then Exit Sub
+    ' A batch already running is not started again.
+    If LISTS Is Nothing Or FORM_PROCESS IsNot Nothing Then Exit Sub
 
     Dim LIST_INDEX, LIST_SUCCESS As Integer
     Dim CONDITION_TRANSCODE As Boolean
@@ -756,6 +764,8 @@ Private Sub STAGE_ALL_RUNNING()
     LIST_SUCCESS = 0
 
     For LIST_INDEX = 0 To LISTS.Length - 1
+        ' A stop asked for on the progress window ends the batch before the next file.
+        If FORM_PROCESS.__stop Then Exit For
 
         FORM_PROCESS.__task = LIST_INDEX + 1
         FORM_PROCESS.__value = 0
@@ -765,11 +775,13 @@ Private Sub STAGE_ALL_RUNNING()
         LISTS(LIST_INDEX) = STAGE_000_PREPARE(LISTS(LIST_INDEX))
         ' STAGE_000 must run first, because it sets the temporary names that every later stage
         ' reads and STAGE_004 deletes.
-        STAGE_001_SUBTITLE(LISTS(LIST_INDEX))
+        CONDITION = STAGE_001_SUBTITLE(LISTS(LIST_INDEX))
 
         CONDITION_TRANSCODE = False
 
-        If Config.ForceToTransCoding Then
+        If Not CONDITION Then
+            ' A subtitle that can not be converted leaves the record out, counted as an error.
+        ElseIf Config.ForceToTransCoding Then
             ' ABOVE IS SHOW HOW TO CONVERT VIDEO TO MPEG4 & H.264 
             ' & CONVERT AUDIO INTO AAC-LC
             If Config.ForceToUseOriginalIfCompatible Then
@@ -834,7 +846,7 @@ Private Sub STAGE_ALL_RUNNING()
         Application.DoEvents()
     Next
 
-    ' The stop flag is read and reset here, after the loop has finished.
+    ' The stop flag is reset here, after the loop has ended.
     If FORM_PROCESS.__stop Then
         FORM_PROCESS.__stop = False
         MsgBox("Process has been interrupted by user !!!", MsgBoxStyle.OkOnly, "Information")

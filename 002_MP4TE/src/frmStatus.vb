@@ -24,8 +24,8 @@ Public Class frmStatus
         Dim msg As String
         Dim output As IO.StreamReader = New StreamReader(MyProcess.StandardOutput.BaseStream)
         ' ReadLine waits for a full line, so the form repaints only between lines; DoEvents keeps
-        ' Cancel clickable.
-        While MyProcess.HasExited = False
+        ' Cancel clickable. Every line is read until the output ends.
+        While Not output.EndOfStream
             msg = output.ReadLine()
             If msg IsNot Nothing Then
                 txtMessage.Text = msg
@@ -34,6 +34,8 @@ Public Class frmStatus
             End If
             Application.DoEvents()
         End While
+        output.Close()
+        MyProcess.Close()
 
         Me.Dispose()
     End Sub
@@ -47,7 +49,11 @@ Public Class frmStatus
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        MyProcess.Kill()
+        Try
+            MyProcess.Kill()
+        Catch ex As InvalidOperationException
+            ' The process has already ended, or has not been started yet.
+        End Try
         Me.Dispose()
     End Sub
 

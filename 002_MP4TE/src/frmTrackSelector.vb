@@ -79,22 +79,22 @@ Public Class frmTrackSelector
         End If
         If Video.__CABAC Then       ' cabac
             If sub_txt <> "" Then sub_txt += "/"
-            txt += "CABAC "
+            sub_txt += "CABAC"
         End If
         qpel = Video.__QPel         ' qpel
         If qpel Then
             If sub_txt <> "" Then sub_txt += "/"
-            txt += "QPel"
+            sub_txt += "QPel"
         End If
         gmc = Video.__GMC           ' gmc
         If gmc <> 0 Then
             If sub_txt <> "" Then sub_txt += "/"
-            txt += "GMC=" & Video.__GMC
+            sub_txt += "GMC=" & Video.__GMC
         End If
         pbs = Video.__PacketBitStream ' packet stream
         If pbs Then
             If sub_txt <> "" Then sub_txt += "/"
-            txt += "PBS"
+            sub_txt += "PBS"
         End If
 
         If sub_txt <> "" Then txt += " [" & sub_txt & "]"
@@ -139,7 +139,11 @@ Public Class frmTrackSelector
     Private Sub SetRecordTitle(ByVal Control As CheckedListBox, ByVal Title() As NORRALIN.TITLE_RECORD)
         Dim txt As String
         Dim ext As String
-        ' clbAddon is always cleared, whatever control is passed in.
+        ' The checks on screen go back into the records first, so a rebuild keeps the user's
+        ' choices. clbAddon is always cleared, whatever control is passed in.
+        For i As Integer = 0 To clbAddon.Items.Count - 1
+            Title(i).Checked = clbAddon.GetItemChecked(i)
+        Next
         clbAddon.Items.Clear()
         If Title IsNot Nothing Then
             For i As Integer = 0 To Title.Length - 1
@@ -214,7 +218,7 @@ Public Class frmTrackSelector
             str = "" & filedrop(i)
             str = str.Trim
 
-            ' The rebuild takes check states from the records, not from the list on screen.
+            ' The rebuild keeps the check states on screen, and the new title comes in checked.
             If AddTitle(str) = True Then SetRecordTitle(clbAddon, varTrack.TITLE)
         Next
     End Sub
@@ -239,8 +243,8 @@ Public Class frmTrackSelector
     Private Sub btnApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnApply.Click
         If clbAddon.SelectedIndex > -1 Then
             ' Takes the three-letter code between the brackets, for example "[eng] English" gives
-            ' "eng".
-            varTrack.TITLE(clbAddon.SelectedIndex).Language = cbLanguage.Text.Substring(1, 3)
+            ' "eng". With no language chosen the code stays as it was.
+            If cbLanguage.Text.Length > 3 Then varTrack.TITLE(clbAddon.SelectedIndex).Language = cbLanguage.Text.Substring(1, 3)
             varTrack.TITLE(clbAddon.SelectedIndex).FontName = txtFont.Text.Trim.Split(",")(0).Trim
             ' Val reads only the leading number, so "Arial, 12pt" gives a size of 12.
             varTrack.TITLE(clbAddon.SelectedIndex).FontSize = CSng(Val(txtFont.Text.Trim.Split(",")(1).Trim))

@@ -74,17 +74,20 @@ Module modMain
         If System.IO.File.Exists(Filename) Then
             Dim a As Integer = FreeFile()
             FileOpen(a, Filename, OpenMode.Input)
-            Input(a, Config.ForceToTransCoding)
-            Input(a, Config.ForceToUseOriginalIfCompatible)
-            Input(a, Config.MultiThreadsForH264)
-            ' CType does not check range, so an unknown number loads as an unnamed enum value;
-            ' CInt throws on non-numeric text.
-            Config.VideoTransCodeMethod = CType(CInt(LineInput(a).Trim), VideoTransCodeMethod)
-            Config.VideoScreenSize = CType(CInt(LineInput(a).Trim), VideoScreenSize)
-            Config.VideoBitRate = CType(CInt(LineInput(a).Trim), VideoBitRate)
-            Config.AudioBitRate = CType(CInt(LineInput(a).Trim), AudioBitRate)
-            Input(a, Config.AudioNomalization)
-            FileClose(a)
+            Try
+                Input(a, Config.ForceToTransCoding)
+                Input(a, Config.ForceToUseOriginalIfCompatible)
+                Input(a, Config.MultiThreadsForH264)
+                ' CType does not check range, so an unknown number loads as an unnamed enum value;
+                ' CInt throws on non-numeric text, and the file is closed all the same.
+                Config.VideoTransCodeMethod = CType(CInt(LineInput(a).Trim), VideoTransCodeMethod)
+                Config.VideoScreenSize = CType(CInt(LineInput(a).Trim), VideoScreenSize)
+                Config.VideoBitRate = CType(CInt(LineInput(a).Trim), VideoBitRate)
+                Config.AudioBitRate = CType(CInt(LineInput(a).Trim), AudioBitRate)
+                Input(a, Config.AudioNomalization)
+            Finally
+                FileClose(a)
+            End Try
         Else
             ' Only a missing file falls back here; a short or malformed file raises an error
             ' instead.

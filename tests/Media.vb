@@ -50,7 +50,7 @@ Friend Module Media
 
     Friend Function WriteSmi(ByVal Filename As String) As String
         File.WriteAllText(Filename, "<SAMI><BODY>" & vbCrLf & "<SYNC Start=500><P Class=KRCC>Annyeong<br>Line two" & vbCrLf &
-                                    "<SYNC Start=1500><P Class=KRCC>&nbsp;" & vbCrLf & "</BODY></SAMI>" & vbCrLf, New System.Text.UTF8Encoding(False))
+                                    "<SYNC Start=2000><P Class=KRCC>&nbsp;" & vbCrLf & "</BODY></SAMI>" & vbCrLf, New System.Text.UTF8Encoding(False))
         Return Filename
     End Function
 

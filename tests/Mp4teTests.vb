@@ -160,11 +160,18 @@ Public Class Mp4teTests
 
         OnDialog(Of frmTrackSelector)(Sub(Selector)
                      Selector.clbDefault.SetItemChecked(1, False)
+                     Selector.clbAddon.SetItemChecked(1, False)
                      ' A dropped subtitle is added once, and the one already attached is not added again.
                      DropOn(Selector, "clbAddOn_DragDrop", Selector.clbAddon, Folder & "extra.srt", Folder & "extra.srt", Folder & "movie.srt")
+                     ' The list keeps the check taken off before the drop.
+                     Assert.Equal({0, 2}, Selector.clbAddon.CheckedIndices.Cast(Of Integer).ToArray)
                      Selector.clbAddon.SelectedIndex = 0
                      Selector.cbLanguage.SelectedIndex = Selector.cbLanguage.FindString("[spa]")
                      Selector.txtFont.Text = "Tahoma, 9pt"
+                     Selector.btnApply.PerformClick()
+                     ' Apply with no language chosen keeps the language.
+                     Selector.cbLanguage.SelectedIndex = -1
+                     Selector.cbLanguage.Text = ""
                      Selector.btnApply.PerformClick()
                      Selector.ClearAllToolStripMenuItem.PerformClick()
                      Assert.Empty(Selector.clbAddon.CheckedIndices)
@@ -252,21 +259,58 @@ Public Class Mp4teTests
     End Sub
 
     <Fact>
+    Public Sub ABatchStopsBeforeTheNextFileAndKeepsItsList()
+        Dim Folder As String = NewFolder("stop")
+        Dim Main As frmMain = Start()
+        OPTION_Default()
+        Drop(Main, MakeXvidAvi(Folder & "one.avi", "-an"), MakeXvidAvi(Folder & "two.avi", "-an"))
+        ' A mux progress line with no count in it moves no bar.
+        Dim Process As FieldInfo = GetType(frmMain).GetField("FORM_PROCESS", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Process.SetValue(Main, New frmProcess)
+        CallPrivate(Main, "Message", "Importing ISO File: one.avi", "mp4box")
+        Process.SetValue(Main, Nothing)
+
+        ' Clear All and Generate do nothing while the batch runs; Cancel stops it.
+        Dim Busy As New Timer With {.Interval = 100}
+        AddHandler Busy.Tick, Sub()
+                                  For Each Status As frmProcess In Application.OpenForms.OfType(Of frmProcess).ToArray
+                                      Busy.Stop()
+                                      Main.ClearAllToolStripMenuItem.PerformClick()
+                                      Main.btnGenerate.PerformClick()
+                                      Status.btnCancel.PerformClick()
+                                  Next
+                              End Sub
+        Busy.Start()
+        Dim Summary As Func(Of String) = OnMessageBox()
+        Main.btnGenerate.PerformClick()
+
+        Assert.Equal("Process has been interrupted by user !!!", Summary())
+        Assert.Equal(2, Lists(Main).Length)
+        Assert.True(File.Exists(Folder & "_one.MP4"))
+        Assert.False(File.Exists(Folder & "_two.MP4"))
+        Main.Close()
+    End Sub
+
+    <Fact>
     Public Sub BatchWithForcedTranscodingEncodesAnMp4()
-        Dim Folder As String = NewFolder("transcode")
+        ' A folder name with a space in it reaches the tools whole.
+        Dim Folder As String = NewFolder("transcode dir")
         ' The MP4 holds a subtitle track of its own (kor), and an .srt stands beside it.
         MakeH264Mp4(Folder & "main.mp4", WriteSrt(Folder & "own.srt"), "main")
         WriteSrt(Folder & "main [eng].srt")
+        ' A video with no audio track is encoded with the automatic audio bit rate all the same.
+        Make(Folder & "silent.mp4", "-c:v libx264 -profile:v main -pix_fmt yuv420p -an")
 
         Dim Main As frmMain = Start()
         OPTION_Default()
         Config.ForceToTransCoding = True
         Config.VideoScreenSize = VideoScreenSize._480x320
-        Drop(Main, Folder & "main.mp4")
+        Drop(Main, Folder & "main.mp4", Folder & "silent.mp4")
         Dim Summary As Func(Of String) = OnMessageBox()
         Main.btnGenerate.PerformClick()
 
-        Assert.Contains("Success = 1", Summary())
+        Assert.Contains("Success = 2", Summary())
+        Assert.Equal("avc1", New NORRALIN.COMMON().LOAD_VIDEO(Folder & "_silent.MP4").VIDEO.Format)
         Dim Made As TRACK_LIST_RECORD = New NORRALIN.COMMON().LOAD_VIDEO(Folder & "_main.MP4")
         Assert.Equal("avc1", Made.VIDEO.Format)
         Assert.Equal(480, Made.VIDEO.Width)
@@ -275,6 +319,25 @@ Public Class Mp4teTests
         AssertSubtitlesMarked(Folder & "_main.MP4", "kor", "eng")
         Main.Close()
         OPTION_Default()
+    End Sub
+
+    <Fact>
+    Public Sub TheProcessHelpersPassEveryLineAndCancelSafely()
+        Dim Lines As New List(Of String)
+        Dim Reader As New MP4TE.COMMON
+        Reader.CreateThread("seq", "1 300", Sub(Text As String)
+                                                 SyncLock Lines
+                                                     Lines.Add(Text)
+                                                 End SyncLock
+                                             End Sub)
+        Threading.SpinWait.SpinUntil(Function() Lines.Count >= 300, 10000)
+        Threading.Thread.Sleep(200)
+        Assert.Equal(Enumerable.Range(1, 300).Select(Function(N) N.ToString).ToArray, Lines.ToArray)
+
+        ' Cancel on a status window whose process has not started closes it.
+        Dim Status As New frmStatus
+        CallPrivate(Status, "btnCancel_Click", Status.btnCancel, EventArgs.Empty)
+        Assert.True(Status.IsDisposed)
     End Sub
 
 End Class

@@ -10,6 +10,7 @@ Public Class FileioTests
 
         Dim Big As New FILEIO(BYTE_ORDER.MOTOROLA)
         Assert.True(Big.__fileopen(Name))
+        Assert.Equal(CByte(3), Big.__byte(CLng(2)))
         Assert.Equal(CShort(&H102), Big.__int16(CLng(0)))
         Assert.Equal(&H3040506, Big.__int32)
         Assert.Equal(&H708090A0B0C0D0EL, Big.__int64(CLng(6)))
@@ -85,6 +86,14 @@ Public Class AviTests
         Assert.Equal(New FileInfo(Name).Length, Reader.ATOMS(0).Size)
         Assert.Equal("auds", CType(Reader.TRACK(1).strh.DATA, AVI.strh_record).fccType)
 
+        ' An empty LIST at the end of the RIFF is read as a record with no children.
+        Dim Bytes() As Byte = File.ReadAllBytes(Name).Concat(System.Text.Encoding.ASCII.GetBytes("LIST" & ChrW(4) & New String(ChrW(0), 3) & "INFO")).ToArray
+        BitConverter.GetBytes(Bytes.Length - 8).CopyTo(Bytes, 4)
+        File.WriteAllBytes(Folder & "empty-list.avi", Bytes)
+        Dim Load As Task(Of AVI) = Task.Run(Function() New AVI(Folder & "empty-list.avi"))
+        Assert.True(Load.Wait(20000), "the load showed an error box")
+        Assert.Equal(2, Load.Result.TRACKS.Length)
+
         Dim Wave As String = Make(Folder & "a.wav", "-map 1 -c:a pcm_s16le")
         File.Move(Wave, Folder & "wave.avi")
         Assert.Equal(MEDIA_FORMAT.INVALID, New COMMON().LOAD_VIDEO(Folder & "wave.avi").Format)
@@ -104,7 +113,13 @@ Public Class SubtitleTests
         Assert.True(Smi.SRT_SAVE(Folder & "out.any"))
         Dim Saved() As Byte = File.ReadAllBytes(Folder & "out.srt")
         Assert.Equal(New Byte() {&HEF, &HBB, &HBF}, Saved.Take(3).ToArray)
-        Assert.Equal("1|00:00:00,500 --> 00:00:01,500|Annyeong|Line two|", String.Join("|", File.ReadAllLines(Folder & "out.srt")).TrimEnd("|"c) & "|")
+        ' The caption ends where the blank SYNC after it starts.
+        Assert.Equal("1|00:00:00,500 --> 00:00:02,000|Annyeong|Line two|", String.Join("|", File.ReadAllLines(Folder & "out.srt")).TrimEnd("|"c) & "|")
+        ' A P tag with no class, and a last caption with no blank SYNC after it, which ends a second later.
+        File.WriteAllText(Folder & "short.smi", "<SAMI><BODY><SYNC Start=100><P>Hi</BODY></SAMI>")
+        Assert.True(Smi.SMI_LOAD(Folder & "short.smi"))
+        Assert.Equal(1, Smi.__lines)
+        Assert.Equal(1100, Smi.__time_final)
 
         ' An ANSI file with a byte that is not UTF-8 still loads.
         File.WriteAllBytes(Folder & "ansi.srt", System.Text.Encoding.Default.GetBytes("1" & vbCrLf & "00:00:01,000 --> 00:00:02,500" & vbCrLf & "caf") .Concat(New Byte() {&HE9, 13, 10}).ToArray)
@@ -112,6 +127,14 @@ Public Class SubtitleTests
         Assert.True(Srt.SRT_LOAD(Folder & "ansi.srt"))
         Assert.Equal(1000, Srt.__time_first)
         Assert.Equal(2500, Srt.__time_final)
+        ' A missing file fails; an empty one and one cut after an index line load what they hold.
+        Assert.False(Srt.SRT_LOAD(Folder & "missing.srt"))
+        File.WriteAllText(Folder & "empty.srt", "")
+        Assert.True(Srt.SRT_LOAD(Folder & "empty.srt"))
+        Assert.Equal(0, Srt.__lines)
+        File.WriteAllText(Folder & "cut.srt", "1" & vbCrLf & "00:00:01,000 --> 00:00:02,000" & vbCrLf & "A" & vbCrLf & vbCrLf & "2")
+        Assert.True(Srt.SRT_LOAD(Folder & "cut.srt"))
+        Assert.Equal(1, Srt.__lines)
         Assert.Equal(3723004, Srt.__FromSRTime(Srt.__ToSRTime(3723004)))
     End Sub
 
@@ -176,6 +199,10 @@ Public Class CommonTests
         Assert.True(List.AUDIO(0).Checked)
         Assert.Equal(MEDIA_FORMAT.UNKNOWN, New COMMON().GET_INFO(Folder & "a.mkv").Format)
 
+        ' A subtitle track of an MP4 has its own length.
+        Dim Mp4 As TRACK_LIST_RECORD = New COMMON().GET_INFO(MakeH264Mp4(Folder & "a.mp4", WriteSrt(Folder & "a.srt")))
+        Assert.InRange(Mp4.TITLE(0).Length, 1500, 2000)
+
         Dim Info As New MediaInfo("", True)
         Assert.StartsWith("MediaInfoLib", Info.__OPTION("Info_Version"))
         Assert.False(Info.__OPEN(Folder & "missing.avi"))
@@ -200,7 +227,7 @@ Public Class MencoderTests
         Encoder.__opt_output_filename = "out.mp4"
         Assert.True(Encoder.__transcoding(New TRACK_LIST_RECORD, True))
         Dim Echoed As String = Lines.Last(Function(Line) Line IsNot Nothing AndAlso Line.StartsWith("Arguments"))
-        Assert.Contains("-oac mp3lame", Echoed)
+        Assert.Contains("-oac mp3lame -lameopts abr:br=96", Echoed)
         Assert.Contains("-af volnorm -srate 44100", Echoed)
 
         Lines.Clear()
@@ -209,6 +236,53 @@ Public Class MencoderTests
         Echoed = Lines.Last(Function(Line) Line IsNot Nothing AndAlso Line.StartsWith("Arguments"))
         Assert.Contains("-oac faac -faacopts br=96:object=2:mpeg=4:raw -channels 2 -af volnorm -srate 44100", Echoed)
         Assert.Contains("-ovc x264", Echoed)
+
+        ' Two passes of XVID in MP4 name their pass, and a run that does not wait still starts pass
+        ' 2 after pass 1. A new height at the same width is cropped and scaled.
+        Lines.Clear()
+        Encoder.__opt_audio_normalize = False
+        Encoder.__opt_video_codec = MENCODER.VIDEO_CODEC.XVID
+        Encoder.__opt_video_twopass = True
+        Encoder.__opt_video_height = 180
+        Dim Record As New TRACK_LIST_RECORD
+        Record.VIDEO.Width = 320 : Record.VIDEO.Height = 240
+        Assert.True(Encoder.__transcoding(Record))
+        Assert.True(Encoder.__wait(20))
+        Dim Passes() As String = Lines.Where(Function(Line) Line IsNot Nothing AndAlso Line.StartsWith("Arguments")).ToArray
+        Assert.Equal(2, Passes.Length)
+        Assert.Contains("vpass=1:turbo", Passes(0))
+        Assert.Contains("vpass=2 -ofps", Passes(1))
+        Assert.Contains("-vf-add crop=320:180:-1:-1 -vf-add scale=320:180", Passes(1))
+        Assert.DoesNotContain("volnorm", Passes(1))
+    End Sub
+
+    <Fact>
+    Public Sub AStopEndsTheToolsProcess()
+        Dim Encoder As New MENCODER("/usr/bin/yes")
+        Encoder.__transcoding(New TRACK_LIST_RECORD)
+        Threading.Thread.Sleep(500)
+        Encoder.__done = True
+        Assert.True(Encoder.__wait(20))
+        Assert.True(Threading.SpinWait.SpinUntil(Function() Process.GetProcessesByName("yes").Length = 0, 10000))
+    End Sub
+
+    <Fact>
+    Public Sub FfmpegRunsEachCallWithItsOwnArguments()
+        Dim Lines As New List(Of String)
+        Dim Tool As New FFMPEG("/bin/true")
+        Tool.__CallBack(Sub(Text As String, ID As String)
+                            SyncLock Lines
+                                Lines.Add(Text)
+                            End SyncLock
+                        End Sub)
+        Tool.__DEMUX_AUDIO_IN_AVI(New AUDIO_RECORD With {.Filename = "one.avi", .TemporaryFilename = "one.aac"}, 128000)
+        Tool.__DEMUX_AUDIO_IN_AVI(New AUDIO_RECORD With {.Filename = "two.avi", .TemporaryFilename = "two.aac"}, 128000)
+        Assert.True(Threading.SpinWait.SpinUntil(Function()
+                                                     SyncLock Lines
+                                                         Return Lines.Where(Function(Line) Line.StartsWith("PROCESS DONE")).Count = 2
+                                                     End SyncLock
+                                                 End Function, 10000))
+        Assert.Single(Lines.Where(Function(Line) Line.StartsWith("Arguments") AndAlso Line.Contains("one.avi")))
     End Sub
 
 End Class
@@ -223,6 +297,7 @@ Public Class Mp4Tests
         Assert.Equal("avc1", List.VIDEO.Format)
         Assert.Equal(320, List.VIDEO.Width)
         Assert.Equal(240, List.VIDEO.Height)
+        Assert.Equal(25.0F, List.VIDEO.FPS)
         Assert.InRange(List.VIDEO.Length, 1900, 2100)
         Assert.Equal("mp4a", List.AUDIO(0).Format)
         Assert.Equal(44100, List.AUDIO(0).SamplingRate)

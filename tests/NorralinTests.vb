@@ -258,12 +258,17 @@ Public Class MencoderTests
 
     <Fact>
     Public Sub AStopEndsTheToolsProcess()
-        Dim Encoder As New MENCODER("/usr/bin/yes")
+        ' An encoder that goes on writing, even once nobody reads it.
+        Dim Tool As String = NewFolder("stop") & "endless"
+        File.WriteAllText(Tool, "#!/bin/sh" & vbLf & "echo $$ > ""$0.pid""" & vbLf & "trap '' PIPE" & vbLf & "while :; do echo x; sleep 0.05; done" & vbLf)
+        Process.Start("chmod", "+x " & Tool).WaitForExit()
+        Dim Encoder As New MENCODER(Tool)
         Encoder.__transcoding(New TRACK_LIST_RECORD)
         Threading.Thread.Sleep(500)
         Encoder.__done = True
         Assert.True(Encoder.__wait(20))
-        Assert.True(Threading.SpinWait.SpinUntil(Function() Process.GetProcessesByName("yes").Length = 0, 10000))
+        Dim Running As String = "/proc/" & File.ReadAllText(Tool & ".pid").Trim
+        Assert.True(Threading.SpinWait.SpinUntil(Function() Not Directory.Exists(Running), 5000))
     End Sub
 
     <Fact>

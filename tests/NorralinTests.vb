@@ -272,6 +272,13 @@ Public Class MencoderTests
     End Sub
 
     <Fact>
+    Public Sub AMuxerThatCanNotStartEndsItsJob()
+        Dim Box As New MP4BOX("/nonexistent/mp4box.exe")
+        Assert.True(Box.__muxing(New TRACK_LIST_RECORD, True, 20))
+        Assert.True(Box.__done)
+    End Sub
+
+    <Fact>
     Public Sub FfmpegRunsEachCallWithItsOwnArguments()
         Dim Lines As New List(Of String)
         Dim Tool As New FFMPEG("/bin/true")

@@ -1,6 +1,6 @@
 /*
  * Stand-in for the Windows "tools\MediaInfo.DLL" that NORRALIN's MediaInfo class
- * (001_NORRALIN/src/MediaInfo.vb) calls through P/Invoke.
+ * (NORRALIN/src/MediaInfo.vb) calls through P/Invoke.
  *
  * It exports the six functions the class declares and hands each call on to
  * Debian's libmediainfo.so.0, converting strings on the way:

@@ -478,7 +478,7 @@ Private Function STAGE_001_TRANSCODING(ByVal RECORD As TRACK_LIST_RECORD) As Boo
 
     MENCODER.__opt_audio_codec = MENCODER.AUDIO_CODEC.AAC
     MENCODER.__opt_audio_normalize = True
-    MENCODER.__opt_audio_qulaity = 5
+    MENCODER.__opt_audio_quality = 5
 
     Select Case Config.AudioBitRate
         Case AudioBitRate._Automatic

@@ -81,7 +81,7 @@ Public Class AVI
         Public Flags As Int32           '4 bytes 
         Public Priority As Int16        '2 bytes
         Public Language As Int16        '2 bytes
-        Public InitailFrames As Int32   '4 bytes
+        Public InitialFrames As Int32   '4 bytes
         Public Scale As Int32           '4 bytes
         Public Rate As Int32            '4 bytes
         Public Start As Int32           '4 bytes
@@ -109,7 +109,7 @@ Public Class AVI
                 .Flags = IOS.__int32(SeekIndex + 8)
                 .Priority = IOS.__int16(SeekIndex + 12)
                 .Language = IOS.__int16(SeekIndex + 14)
-                .InitailFrames = IOS.__int32(SeekIndex + 16)
+                .InitialFrames = IOS.__int32(SeekIndex + 16)
                 .Scale = IOS.__int32(SeekIndex + 20)
                 .Rate = IOS.__int32(SeekIndex + 24)
                 .Start = IOS.__int32(SeekIndex + 28)
@@ -127,7 +127,7 @@ Public Class AVI
             IOS.__int32(SeekIndex + 8) = value.Flags
             IOS.__int16(SeekIndex + 12) = value.Priority
             IOS.__int16(SeekIndex + 14) = value.Language
-            IOS.__int32(SeekIndex + 16) = value.InitailFrames
+            IOS.__int32(SeekIndex + 16) = value.InitialFrames
             IOS.__int32(SeekIndex + 20) = value.Scale
             IOS.__int32(SeekIndex + 24) = value.Rate
             IOS.__int32(SeekIndex + 28) = value.Start
@@ -152,8 +152,8 @@ Public Class AVI
         Public SizeImage As Int32       '4 bytes
         Public XPelsPerMeter As Int32   '4 bytes
         Public YPelsPerMeter As Int32   '4 bytes
-        Public CirUsed As Int32         '4 bytes
-        Public CirImportant As Int32    '4 bytes
+        Public ClrUsed As Int32         '4 bytes
+        Public ClrImportant As Int32    '4 bytes
 
     End Structure
 
@@ -215,8 +215,8 @@ Public Class AVI
                 .SizeImage = IOS.__int32(SeekIndex + 20)
                 .XPelsPerMeter = IOS.__int32(SeekIndex + 24)
                 .YPelsPerMeter = IOS.__int32(SeekIndex + 28)
-                .CirUsed = IOS.__int32(SeekIndex + 32)
-                .CirImportant = IOS.__int32(SeekIndex + 36)
+                .ClrUsed = IOS.__int32(SeekIndex + 32)
+                .ClrImportant = IOS.__int32(SeekIndex + 36)
             End With
 
 
@@ -232,8 +232,8 @@ Public Class AVI
                 IOS.__int32(SeekIndex + 20) = .SizeImage
                 IOS.__int32(SeekIndex + 24) = .XPelsPerMeter
                 IOS.__int32(SeekIndex + 28) = .YPelsPerMeter
-                IOS.__int32(SeekIndex + 32) = .CirUsed
-                IOS.__int32(SeekIndex + 36) = .CirImportant
+                IOS.__int32(SeekIndex + 32) = .ClrUsed
+                IOS.__int32(SeekIndex + 36) = .ClrImportant
             End With
         End Set
     End Property
@@ -437,9 +437,6 @@ Public Class AVI
         If IOS.__fileopen(Filename) Then
 
             Try
-
-                'GET INFORMATION OF AVI FOR FASTER CHEC
-
 
                 Dim MainList() As ID_RECORD = __get_id_list_all(0, IOS.__filelength, "")
                 Dim i As Int32

@@ -6,12 +6,7 @@ Option Compare Binary
 Imports System.IO
 #End Region
 
-#Region "Namespace NORRALIN"
-#End Region
-
 #Region "Class FILEIO"
-#Region "Namespace DLL"
-#End Region
 Partial Public Class FILEIO
 
 #Region "Variables"
@@ -44,7 +39,7 @@ Partial Public Class FILEIO
     End Sub
 #End Region
 
-#Region "TypeOf"
+#Region "File"
     ''' <summary>
     ''' An empty name reopens the last file. A missing file returns False. An existing one is opened
     ''' for reading and writing, so a read-only file throws.
@@ -356,7 +351,4 @@ Partial Public Class FILEIO
 
 #End Region
 End Class
-#End Region
-
-#Region "Namespace NORRALIN"
 #End Region

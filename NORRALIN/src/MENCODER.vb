@@ -87,8 +87,8 @@ Public Class MENCODER
         ServerMessage("Executable : " & __executable)
         ServerMessage("Arguments  : " & varArguments)
 
-        Dim varDosArgs As New ProcessStartInfo(__executable, varArguments)
-        With varDosArgs
+        Dim varStartInfo As New ProcessStartInfo(__executable, varArguments)
+        With varStartInfo
             .CreateNoWindow = True
             ' Redirecting standard output requires UseShellExecute = False.
             .UseShellExecute = False
@@ -96,10 +96,10 @@ Public Class MENCODER
             .RedirectStandardOutput = True
             .RedirectStandardError = False
         End With
-        Dim varDosExec As New Process
-        varDosExec.StartInfo = varDosArgs
+        Dim varProcess As New Process
+        varProcess.StartInfo = varStartInfo
         Try
-            varDosExec.Start()
+            varProcess.Start()
         Catch ex As Exception
             ' An encoder that can not be started ends the run at once.
             ServerMessage("ERROR : " & ex.Message)
@@ -109,14 +109,14 @@ Public Class MENCODER
 
         ' The stop flag is only checked between lines. ReadLine blocks, so a stop request takes
         ' effect after the encoder's next output line. Every line is read until the output ends.
-        While ((varDosExec.StandardOutput.EndOfStream = False) And (varStop = False))
-            ServerMessage(varDosExec.StandardOutput.ReadLine)
+        While ((varProcess.StandardOutput.EndOfStream = False) And (varStop = False))
+            ServerMessage(varProcess.StandardOutput.ReadLine)
             ' DOEVENTS is invoked on this worker thread, not on the caller's thread.
             If DOEVENTS IsNot Nothing Then DOEVENTS()
         End While
         ' A stop request ends the encoder too.
-        If varStop AndAlso Not varDosExec.HasExited Then varDosExec.Kill()
-        varDosExec.Close()
+        If varStop AndAlso Not varProcess.HasExited Then varProcess.Kill()
+        varProcess.Close()
         ServerMessage("PROCESS DONE : " & Now.ToLongTimeString)
         ' varDone is set only here, after the read loop ends.
         varDone = True
@@ -207,7 +207,7 @@ Public Class MENCODER
     Private varVideoTRELLIS As Boolean = False
     Private varVideoSPEEDY As Boolean = False
     Private varVideoGlobalHeader As Boolean = True
-    Private VarVideoTwoPass As Boolean = False
+    Private varVideoTwoPass As Boolean = False
     Private varVideoLog As String = "$$TEMP$$.log"
     Private varVideoOption_1_of_1 As String = ""
     Private varVideoOption_1_of_2 As String = ""
@@ -430,11 +430,11 @@ Public Class MENCODER
     End Property
     Public Property __opt_video_twopass() As Boolean
         Get
-            Return VarVideoTwoPass
+            Return varVideoTwoPass
         End Get
         Set(ByVal value As Boolean)
             ' No rebuild is needed here, since only the choice between prebuilt variants changes.
-            VarVideoTwoPass = value
+            varVideoTwoPass = value
         End Set
     End Property
 
@@ -522,7 +522,7 @@ Public Class MENCODER
             __opt_audio()
         End Set
     End Property
-    Public Property __opt_audio_qulaity() As Integer
+    Public Property __opt_audio_quality() As Integer
         Get
             Return varAudioQuality
         End Get
@@ -642,7 +642,7 @@ Public Class MENCODER
     ''' applies to pass 2. If pass 1 returns False, the result stays at the default False.
     ''' </summary>
     Public Function __transcoding(ByVal RECORD As TRACK_LIST_RECORD, Optional ByVal Wait As Boolean = False) As Boolean
-        If VarVideoTwoPass Then
+        If varVideoTwoPass Then
             If __transcoding_1_of_2(RECORD, True) Then
                 __transcoding = __transcoding_2_of_2(RECORD, Wait)
             End If

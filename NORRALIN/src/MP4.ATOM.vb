@@ -27,7 +27,7 @@ Partial Public Class MP4
         If SeekIndex < 0 OrElse SeekIndex + 8 > IOS.__filelength Then Return Result
 
         ' The size is unsigned, so 2 GB to 4 GB atoms must not turn negative.
-        Size = CLng(IOS.__int32(CLng(SeekIndex))) And &HFFFFFFFFL
+        Size = CLng(IOS.__int32(SeekIndex)) And &HFFFFFFFFL
         Result.ID = IOS.__str(False, 4)
 
         If Size = 1 Then
@@ -85,7 +85,7 @@ Partial Public Class MP4
     ''' its 8-byte header at SeekIndex - 8, cut at the end of the file.
     ''' </summary>
     Private Function __payload_length(ByVal SeekIndex As Long) As Long
-        Dim Size As Long = CLng(IOS.__int32(CLng(SeekIndex - 8))) And &HFFFFFFFFL
+        Dim Size As Long = CLng(IOS.__int32(SeekIndex - 8)) And &HFFFFFFFFL
 
         If SeekIndex + Size - 8 > IOS.__filelength Then Return IOS.__filelength - SeekIndex
         Return Size - 8
@@ -113,7 +113,7 @@ Partial Public Class MP4
         Get
             Dim D As tkhd_record
 
-            D.version = IOS.__byte(CLng(SeekIndex))
+            D.version = IOS.__byte(SeekIndex)
             D.flags = IOS.__byte(3)
             D.creation_time = __time(D.version)
             D.modification_time = __time(D.version)
@@ -133,7 +133,7 @@ Partial Public Class MP4
             Return D
         End Get
         Set(ByVal value As tkhd_record)
-            IOS.__byte(CLng(SeekIndex)) = value.version
+            IOS.__byte(SeekIndex) = value.version
             IOS.__byte(3) = value.flags
             __time(value.version) = value.creation_time
             __time(value.version) = value.modification_time
@@ -159,7 +159,7 @@ Partial Public Class MP4
         Get
             Dim D As mdhd_record
 
-            D.version = IOS.__byte(CLng(SeekIndex))
+            D.version = IOS.__byte(SeekIndex)
             D.flags = IOS.__byte(3)
             D.creation_time = __time(D.version)
             D.modification_time = __time(D.version)
@@ -171,7 +171,7 @@ Partial Public Class MP4
             Return D
         End Get
         Set(ByVal value As mdhd_record)
-            IOS.__byte(CLng(SeekIndex)) = value.version
+            IOS.__byte(SeekIndex) = value.version
             IOS.__byte(3) = value.flags
             __time(value.version) = value.creation_time
             __time(value.version) = value.modification_time
@@ -191,7 +191,7 @@ Partial Public Class MP4
             Dim D As hdlr_record
             Dim NameLength As Long = __payload_length(SeekIndex) - 24
 
-            D.version = IOS.__byte(CLng(SeekIndex))
+            D.version = IOS.__byte(SeekIndex)
             D.flag = IOS.__byte(3)
             D.type = IOS.__str(False, 4)
             D.subtype = IOS.__str(False, 4)
@@ -209,7 +209,7 @@ Partial Public Class MP4
         Set(ByVal value As hdlr_record)
             Dim NameLength As Long = __payload_length(SeekIndex) - 24
 
-            IOS.__byte(CLng(SeekIndex)) = value.version
+            IOS.__byte(SeekIndex) = value.version
             IOS.__byte(3) = value.flag
             IOS.__str(False, 4) = value.type
             IOS.__str(False, 4) = value.subtype
@@ -234,7 +234,7 @@ Partial Public Class MP4
             Dim EntryIndex As Long
             Dim Count As Integer = 0
 
-            D.version = IOS.__byte(CLng(SeekIndex))
+            D.version = IOS.__byte(SeekIndex)
             D.flag = IOS.__byte(3)
             D.number_of_entries = IOS.__int32
             D.entries = Nothing
@@ -244,7 +244,7 @@ Partial Public Class MP4
                 Dim E As stsd_sub_record = Nothing
                 Dim Rest As Long
 
-                E.sample_description_size = IOS.__int32(CLng(EntryIndex))
+                E.sample_description_size = IOS.__int32(EntryIndex)
                 If E.sample_description_size < STSD_ENTRY_HEADER OrElse EntryIndex + E.sample_description_size > LimitLocate Then Exit Do
 
                 E.data_format = IOS.__str(False, 4)
@@ -311,7 +311,7 @@ Partial Public Class MP4
         Set(ByVal value As stsd_record)
             Dim EntryIndex As Long
 
-            IOS.__byte(CLng(SeekIndex)) = value.version
+            IOS.__byte(SeekIndex) = value.version
             IOS.__byte(3) = value.flag
             IOS.__int32 = value.number_of_entries
 
@@ -322,7 +322,7 @@ Partial Public Class MP4
                 Dim E As stsd_sub_record = value.entries(I)
                 Dim Rest As Long
 
-                IOS.__int32(CLng(EntryIndex)) = E.sample_description_size
+                IOS.__int32(EntryIndex) = E.sample_description_size
                 IOS.__str(False, 4) = E.data_format
                 IOS.__int32 = E.reserved00
                 IOS.__int16 = E.reserved01

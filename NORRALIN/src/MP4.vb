@@ -23,13 +23,13 @@ Partial Public Class MP4
 
     Structure dref_record
         Dim version As Byte
-        Dim falg() As Byte
+        Dim flag() As Byte
         Dim number_of_entries As Integer
         Dim entries() As dref_sub_record
     End Structure
 
     Structure stsc_sub_record
-        Dim fitst_chunk As Integer
+        Dim first_chunk As Integer
         Dim samples_per_chunk As Integer
         Dim sample_description_index As Integer
     End Structure
@@ -56,7 +56,7 @@ Partial Public Class MP4
     Structure stsd_avcC_record
         Dim configurationVersion As Byte
         Dim AVCProfileIndication As Byte
-        Dim profile_compatiblity As Byte
+        Dim profile_compatibility As Byte
         Dim lengthSizeMinusOne As Byte
         Dim numOfSequenceParameterSets As Byte
         Dim data() As Byte
@@ -154,8 +154,8 @@ Partial Public Class MP4
     Structure hmhd_record
         Dim version As Byte
         Dim flag() As Byte
-        Dim maxPUDsize As Short
-        Dim avgPUDsize As Short
+        Dim maxPDUsize As Short
+        Dim avgPDUsize As Short
         Dim maxbitrate As Integer
         Dim avgbitrate As Integer
         Dim reserved As Integer
@@ -241,7 +241,7 @@ Partial Public Class MP4
     Public FILE As FILE_RECORD
     Public TRACKS() As TRACK_RECORD
 #End Region
-#Region "Mentods"
+#Region "Methods"
     Private Function __toFloat16(ByVal value As Integer) As Single
         Return value / (256 * 256)
     End Function
@@ -629,7 +629,7 @@ Partial Public Class MP4
                 Length = ((CLng(MDHD.duration) * 1000L) \ MDHD.timescale)
             End If
 
-            Select Case CType(TRACKS(I).hdlr.DATA, hdlr_record).subtype
+            Select Case HDLR.subtype
                 Case "vide"
                     Result.VIDEO.Filename = IOS.__filename
                     Result.VIDEO.TrackID = TKHD.track_ID

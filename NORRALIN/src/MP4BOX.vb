@@ -27,9 +27,9 @@ Public Class MP4BOX
         Me.ServerMessage("Executable : " & __executable, "mp4box")
         Me.ServerMessage("Arguments  : " & varArguments, "mp4box")
 
-        Dim LnchPsInfo As New ProcessStartInfo(__executable, varArguments)
+        Dim varStartInfo As New ProcessStartInfo(__executable, varArguments)
 
-        With LnchPsInfo
+        With varStartInfo
             .CreateNoWindow = True
             .UseShellExecute = False
             .RedirectStandardInput = False
@@ -37,10 +37,10 @@ Public Class MP4BOX
             .RedirectStandardError = False
         End With
 
-        Dim LnchPs As New Process
-        LnchPs.StartInfo = LnchPsInfo
+        Dim varProcess As New Process
+        varProcess.StartInfo = varStartInfo
         Try
-            LnchPs.Start()
+            varProcess.Start()
         Catch ex As Exception
             ' A tool that can not be started ends the job at once.
             ServerMessage("ERROR : " & ex.Message, "mp4box")
@@ -49,14 +49,14 @@ Public Class MP4BOX
         End Try
         ' Runs until the tool's output ends or a stop is asked for through __done. Only standard
         ' output is redirected, so only its lines reach the STDOUT callback.
-        While (Not LnchPs.StandardOutput.EndOfStream) And Not (varStop)
+        While (Not varProcess.StandardOutput.EndOfStream) And Not (varStop)
             ' ReadLine blocks until a line arrives, and the callbacks run on the worker thread,
             ' not the caller's.
-            ServerMessage(LnchPs.StandardOutput.ReadLine, "mp4box")
+            ServerMessage(varProcess.StandardOutput.ReadLine, "mp4box")
             If DOEVENTS IsNot Nothing Then DOEVENTS.Invoke()
         End While
-        If varStop AndAlso Not LnchPs.HasExited Then LnchPs.Kill()
-        LnchPs.Close()
+        If varStop AndAlso Not varProcess.HasExited Then varProcess.Kill()
+        varProcess.Close()
 
         Me.ServerMessage("PROCESS DONE : " & Now.ToLongTimeString, "mp4box")
         ' Set only after the loop ends, and __wait polls this flag.
@@ -171,8 +171,8 @@ Public Class MP4BOX
         Select Case System.IO.Path.GetExtension(Filename).ToLower
             ' The "#" plus the track number picks one track of an existing container, for example
             ' "movie.mp4#2".
-            Case ".mp4" : __arguments_add = "-add " & Chr(34) & Filename & "#" & CInt(TrackID) & Chr(34)
-            Case ".m4v" : __arguments_add = "-add " & Chr(34) & Filename & "#" & CInt(TrackID) & Chr(34)
+            Case ".mp4" : __arguments_add = "-add " & Chr(34) & Filename & "#" & TrackID & Chr(34)
+            Case ".m4v" : __arguments_add = "-add " & Chr(34) & Filename & "#" & TrackID & Chr(34)
             ' AVI picks the track by type, so TrackID is not used.
             Case ".avi" : __arguments_add = "-add " & Chr(34) & Filename & "#" & "video" & Chr(34)
             ' Raw streams take no track selector.
@@ -191,7 +191,7 @@ Public Class MP4BOX
         If (System.IO.File.Exists(Filename) = False) Then Return False
 
         Select Case System.IO.Path.GetExtension(Filename).ToLower
-            Case ".mp4" : __arguments_add = "-add " & Chr(34) & Filename & "#" & CInt(TrackID) & Chr(34)
+            Case ".mp4" : __arguments_add = "-add " & Chr(34) & Filename & "#" & TrackID & Chr(34)
             ' The language is appended, for example "x.aac#audio:lang=und".
             Case ".avi" : __arguments_add = "-add " & Chr(34) & Filename & "#audio" & ":lang=" + Language & Chr(34)
             Case ".aac" : __arguments_add = "-add " & Chr(34) & Filename & "#audio" & ":lang=" + Language & Chr(34)
@@ -209,7 +209,7 @@ Public Class MP4BOX
         If (System.IO.File.Exists(Filename) = False) Then Return False
 
         Select Case System.IO.Path.GetExtension(Filename).ToLower
-            Case ".mp4" : __arguments_add = "-add " & Chr(34) & Filename & "#" & CInt(TrackID) & Chr(34)
+            Case ".mp4" : __arguments_add = "-add " & Chr(34) & Filename & "#" & TrackID & Chr(34)
             Case ".srt"
 
                 ' Empty values and size 0 fall back to the optional defaults, giving for example
@@ -218,7 +218,7 @@ Public Class MP4BOX
                 If FontName = "" Then FontName = "Arial"
                 If FontSize = 0 Then FontSize = 12
 
-                __arguments_add = "-add " & Chr(34) & Filename & ":lang=" + Language & ":font=" + FontName & ":size=" & CInt(FontSize) & Chr(34)
+                __arguments_add = "-add " & Chr(34) & Filename & ":lang=" + Language & ":font=" + FontName & ":size=" & FontSize & Chr(34)
             Case Else
                 If STDOUT IsNot Nothing Then STDOUT.Invoke("ERROR : Unsupported Subtitle file extension '" & Filename & "'", "system_log")
                 Return False

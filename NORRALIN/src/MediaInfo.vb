@@ -1,8 +1,5 @@
 Imports System.Runtime.InteropServices
 
-#Region "Namespace NORRALIN"
-#End Region
-
 #Region "MediaInfo"
 Public Class MediaInfo
 
@@ -301,7 +298,6 @@ Public Class MediaInfo
         ' empty lines are dropped, so each section header sits directly before its fields, as
         ' __find expects.
         Dim filedata() As String = (__INFORMATION(__Command.Complete, "1").Trim.Replace(vbCrLf, vbCr)).Split(New String() {vbCr}, StringSplitOptions.RemoveEmptyEntries)
-        Dim nameofgroup As String = ""
         If Not (filedata Is Nothing) Then
             result.VIDEO = __get_video(filedata)
             'AUDIO
@@ -371,7 +367,4 @@ Public Class MediaInfo
 #End Region
 
 End Class
-#End Region
-
-#Region "Namespace NORRALIN"
 #End Region

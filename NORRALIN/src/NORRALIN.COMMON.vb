@@ -129,7 +129,6 @@ Public Class COMMON
     ''' </summary>
     Public Function IsSupportedVideo(ByVal Filename As String) As Boolean
         Dim varRead As String = IO.Path.GetExtension(Filename).ToLower
-        ''..................................MPEG......
         If varRead = ".mp4" OrElse varRead = ".m4v" Then Return True
         If varRead = ".avi" Then Return True
 
@@ -146,7 +145,6 @@ Public Class COMMON
     ''' </summary>
     Public Function IsSupportedAudio(ByVal Filename As String) As Boolean
         Dim varRead As String = IO.Path.GetExtension(Filename).ToLower
-        ''..................................MPEG......
         If varRead = ".mp4" OrElse varRead = ".m4v" Then Return True
         If varRead = ".avi" Then Return True
 
@@ -245,7 +243,6 @@ Public Class COMMON
         If IsSupportedVideo(Filename) Then
             Select Case IO.Path.GetExtension(Filename).ToLower
                 Case ".avi"
-                    Dim varAVI As New AVI("")
                     varTRACKLIST = varMediaInfo.__RECORDS(Filename)
                     If varTRACKLIST.VIDEO.Filename <> "" Then
                         varTRACKLIST.Format = MEDIA_FORMAT.AVI
@@ -395,7 +392,7 @@ Public Class COMMON
                 End If
 
             Case ".smi"
-                If varSUBTITLE.SMI_LOAD(Filename) = True = True Then
+                If varSUBTITLE.SMI_LOAD(Filename) = True Then
                     varReturn.Length = varSUBTITLE.__time_final()
                     varReturn.Format = "smi"
                     ' Swaps the three-letter extension, so "movie.smi" becomes "movie.srt". This

@@ -36,9 +36,7 @@ Public Class FFMPEG
     ''' Arguments are the ones given when this run was started, so a later call can not change them.
     ''' </summary>
     Private Sub Server(ByVal Arguments As Object)
-        ''' Check Executable
         If __Executable.Trim = String.Empty Then Exit Sub
-        ''' Start Process
         ServerMessage("PROCESS START : " & Now.ToLongTimeString)
         ServerMessage("Executable : " & __Executable)
         ServerMessage("Arguments  : " & Arguments)
@@ -61,13 +59,12 @@ Public Class FFMPEG
             Exit Sub
         End Try
 
-        ''' Flush Input Buffer
         Dim varReader As IO.StreamReader = varProcess.StandardError
 
         ' ReadLine blocks until a line arrives, so a stop request takes effect only after the next
         ' line; it then ends the process. Every line is read until stderr ends.
         Do Until varReader.EndOfStream Or varStop = True
-            ServerMessage(varProcess.StandardError.ReadLine)
+            ServerMessage(varReader.ReadLine)
             If DOEVENTS IsNot Nothing Then DOEVENTS.Invoke()
         Loop
         If varStop AndAlso Not varProcess.HasExited Then varProcess.Kill()
@@ -118,7 +115,7 @@ Public Class FFMPEG
     ''' MaximumWaitTime is in seconds of the VB Timer, and the default means no limit. Returns False
     ''' on timeout.
     ''' </summary>
-    Public Function __Wait(Optional ByVal MaximumWaitTime As Double = 1.7976931348623157E+308) As Boolean
+    Public Function __Wait(Optional ByVal MaximumWaitTime As Double = Double.MaxValue) As Boolean
         Dim varStartTime As Double = Timer
         Do While Timer - varStartTime < MaximumWaitTime
             If DOEVENTS IsNot Nothing Then DOEVENTS.Invoke()
@@ -141,7 +138,7 @@ Public Class FFMPEG
     End Sub
 
 
-#Region "..:: FFMPEG INIT ::.."
+#Region "Commands"
     Public Sub __DEMUX_VIDEO_IN_AVI(ByVal RECORD As VIDEO_RECORD, Optional ByVal Wait As Boolean = False)
         ' -y overwrites the output. The video stream is copied unchanged into a raw file, and
         ' audio is dropped.

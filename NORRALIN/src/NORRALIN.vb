@@ -20,7 +20,7 @@ Public Class SUBTITLE
     ''' 24.
     ''' </summary>
     Public Function __ToSRTime(ByVal value As Integer) As String
-        DIM hh, mm, ss, xxx As Integer
+        Dim hh, mm, ss, xxx As Integer
         hh = CInt(value \ 3600000)
         mm = CInt((value Mod 3600000) \ 60000)
         ss = CInt((value Mod 60000) \ 1000)
@@ -107,16 +107,16 @@ Public Class SUBTITLE
     Private Function __smi_extract_by_key(ByVal buffer As String, ByVal startkey As String, ByVal endkey As String) As String
         Dim startpos As Integer
         Dim endpos As Integer
-        Dim linker As Integer
+        Dim tagend As Integer
         ' Tags are matched case-insensitively on an upper-case copy. With BODY and /BODY, "<body
         ' x>abc</body>" gives "abc".
         startpos = InStr(buffer.ToUpper, "<" & startkey.ToUpper)
         If startpos > 0 Then
-            linker = InStr(startpos + 1, buffer, ">")
-            If linker > 0 Then
-                endpos = InStr(linker + 1, buffer.ToUpper, "<" & endkey.ToUpper)
-                If (endpos - linker - 1) > 0 Then
-                    Return Mid(buffer, linker + 1, endpos - linker - 1)
+            tagend = InStr(startpos + 1, buffer, ">")
+            If tagend > 0 Then
+                endpos = InStr(tagend + 1, buffer.ToUpper, "<" & endkey.ToUpper)
+                If (endpos - tagend - 1) > 0 Then
+                    Return Mid(buffer, tagend + 1, endpos - tagend - 1)
                 End If
             End If
         End If
@@ -204,7 +204,7 @@ Public Class SUBTITLE
         Dim buffer As String
         Dim skipper() As String
         Dim i, k, p, q As Integer
-        Dim h, ms As String
+        Dim synctag, ptag As String
 
         ' A missing or unreadable file yields a lone vbCr, which trims to "" and returns False.
         buffer = __file_load_as_string(Filename).Trim
@@ -236,17 +236,17 @@ Public Class SUBTITLE
                 ' A SYNC or P tag opens a new record only once the current one has text, so a SYNC
                 ' followed by its P fills a single record.
                 If SMI(k).TEXT <> "" Then k += 1
-                h = buff(i).Replace(" ", "").ToUpper
-                p = InStr(h, "START=")
+                synctag = buff(i).Replace(" ", "").ToUpper
+                p = InStr(synctag, "START=")
                 ' Val reads only the leading digits, so "START=1000>" gives 1000.
-                SMI(k).BTime = CInt(Val(Mid(h, p + 6)))
+                SMI(k).BTime = CInt(Val(Mid(synctag, p + 6)))
             ElseIf buff(i).ToUpper.StartsWith("<P") Then
                 If SMI(k).TEXT <> "" Then k += 1
-                ms = buff(i).Replace(" ", "").ToUpper
-                p = InStr(ms, "CLASS=")
+                ptag = buff(i).Replace(" ", "").ToUpper
+                p = InStr(ptag, "CLASS=")
                 ' Drops the last character, the ">" that closes the tag. A P tag with no class
                 ' leaves the code empty.
-                If p > 0 Then SMI(k).LCode = Mid(ms, p + 6, ms.Length - p - 6)
+                If p > 0 Then SMI(k).LCode = Mid(ptag, p + 6, ptag.Length - p - 6)
             ElseIf buff(i).ToUpper.StartsWith("<BR") Then
                 SMI(k).TEXT &= "<BR>"
             ElseIf buff(i).ToUpper.StartsWith("<") Then

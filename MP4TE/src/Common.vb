@@ -2,7 +2,6 @@ Imports System
 Imports System.Threading
 Imports System.IO
 Imports System.Windows.Forms
-Imports System.Threading.Thread
 
 Public Class COMMON
     Public Executable As String = ""
@@ -29,7 +28,6 @@ Public Class COMMON
 
 
         Dim r As StreamReader = p.StandardOutput
-        Dim br As New BinaryReader(r.BaseStream)
 
 
         ' Every line is read until the output ends.

@@ -38,7 +38,7 @@ Public Class frmAdvanced
         cbScreenSize.SelectedIndex = Config.VideoScreenSize
         cbVideoBitRate.SelectedIndex = Config.VideoBitRate
         cbBitRate.SelectedIndex = Config.AudioBitRate
-        chkNormalize.Checked = Config.AudioNomalization
+        chkNormalize.Checked = Config.AudioNormalization
 
     End Sub
 
@@ -55,7 +55,7 @@ Public Class frmAdvanced
         Config.VideoScreenSize = cbScreenSize.SelectedIndex
         Config.VideoBitRate = cbVideoBitRate.SelectedIndex
         Config.AudioBitRate = cbBitRate.SelectedIndex
-        Config.AudioNomalization = chkNormalize.Checked
+        Config.AudioNormalization = chkNormalize.Checked
 
         Close()
     End Sub

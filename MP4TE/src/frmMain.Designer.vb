@@ -28,7 +28,7 @@ Partial Class frmMain
         Me.lvList = New System.Windows.Forms.ListView
         Me.cm = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.SelectAllToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.UnselectAllToolStripMenuItem = New System.Windows.Forms.ToolStripSeparator
+        Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator
         Me.ClearAllToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.ClearSelectedItemsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.Label2 = New System.Windows.Forms.Label
@@ -77,7 +77,7 @@ Partial Class frmMain
         '
         'cm
         '
-        Me.cm.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.SelectAllToolStripMenuItem, Me.UnselectAllToolStripMenuItem, Me.ClearAllToolStripMenuItem, Me.ClearSelectedItemsToolStripMenuItem})
+        Me.cm.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.SelectAllToolStripMenuItem, Me.ToolStripSeparator1, Me.ClearAllToolStripMenuItem, Me.ClearSelectedItemsToolStripMenuItem})
         Me.cm.Name = "cm"
         Me.cm.Size = New System.Drawing.Size(205, 76)
         '
@@ -87,10 +87,10 @@ Partial Class frmMain
         Me.SelectAllToolStripMenuItem.Size = New System.Drawing.Size(204, 22)
         Me.SelectAllToolStripMenuItem.Text = "Select All"
         '
-        'UnselectAllToolStripMenuItem
+        'ToolStripSeparator1
         '
-        Me.UnselectAllToolStripMenuItem.Name = "UnselectAllToolStripMenuItem"
-        Me.UnselectAllToolStripMenuItem.Size = New System.Drawing.Size(201, 6)
+        Me.ToolStripSeparator1.Name = "ToolStripSeparator1"
+        Me.ToolStripSeparator1.Size = New System.Drawing.Size(201, 6)
         '
         'ClearAllToolStripMenuItem
         '
@@ -272,7 +272,7 @@ Partial Class frmMain
     Friend WithEvents btnGenerate As System.Windows.Forms.Button
     Friend WithEvents cm As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents SelectAllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents UnselectAllToolStripMenuItem As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents ClearAllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ClearSelectedItemsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents pb As System.Windows.Forms.ProgressBar

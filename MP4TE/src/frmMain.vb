@@ -193,8 +193,8 @@ Private Sub Message(ByVal Text As String, Optional ByVal ID As String = "system_
     ' The tools call back from their reader threads: the call is handed over to this form's thread.
     If InvokeRequired Then Invoke(New MethodInvoker(Sub() Message(Text, ID))) : Exit Sub
     Dim ITEM As String
-    Dim CMD(), VALUES(), LIST() As String
-    Dim INDEX, IDX As Integer
+    Dim VALUES(), LIST() As String
+    Dim INDEX As Integer
 
     If FORM_PROCESS IsNot Nothing Then
         If ID.StartsWith("system") Then
@@ -291,8 +291,6 @@ End Sub
 
 Private Function STAGE_000_PREPARE(ByVal RECORD As TRACK_LIST_RECORD) As TRACK_LIST_RECORD
     Dim INDEX As Integer
-    Dim TITLE_INDEX As Integer
-    Dim FILENAME As String
     Dim FOLDER As String = txtOutputFolder.Text.Trim
 
     ' A folder text starting with "{" is the placeholder, meaning "write next to the source
@@ -308,15 +306,12 @@ Private Function STAGE_000_PREPARE(ByVal RECORD As TRACK_LIST_RECORD) As TRACK_L
     ' starts.
     RECORD.TemporaryFilename = FOLDER & "$$TEMP$$.MP4"
 
-    ' VERIFICATION OF TRACK LIST
-    '   PREPARE FILENAME AND TEMPORARY WORKAROUND
-    '   WITCH TRACK NEED TO CONVERT PROCESS
     RECORD.VIDEO.ReasonToConvert = TOOL_COMMON.NEED_TO_CONVERT(RECORD.VIDEO)
 
 
-    ' A ReasonToConvert of 0 means the track is used as it is. Its temporary name equals the
+    ' A ReasonToConvert of NONE means the track is used as it is. Its temporary name equals the
     ' source name, and that equality is what stops STAGE_004 from deleting the input file.
-    If RECORD.VIDEO.ReasonToConvert = 0 Then
+    If RECORD.VIDEO.ReasonToConvert = REASON_TO_CONVERT.NONE Then
         RECORD.VIDEO.NeedToConvert = False
         RECORD.VIDEO.TemporaryFilename = RECORD.VIDEO.Filename
     Else
@@ -328,7 +323,7 @@ Private Function STAGE_000_PREPARE(ByVal RECORD As TRACK_LIST_RECORD) As TRACK_L
         For INDEX = 0 To RECORD.AUDIO.Length - 1
             RECORD.AUDIO(INDEX).ReasonToConvert = TOOL_COMMON.NEED_TO_CONVERT(RECORD.AUDIO(INDEX))
 
-            If RECORD.AUDIO(INDEX).ReasonToConvert = 0 Then
+            If RECORD.AUDIO(INDEX).ReasonToConvert = REASON_TO_CONVERT.NONE Then
                 RECORD.AUDIO(INDEX).NeedToConvert = False
                 RECORD.AUDIO(INDEX).TemporaryFilename = RECORD.AUDIO(INDEX).Filename
             Else
@@ -508,7 +503,6 @@ Private Function STAGE_001_TRANSCODING(ByVal RECORD As TRACK_LIST_RECORD) As Boo
         ' MENCODER writes straight to the record's temporary file. Subtitles, when present, are
         ' added into that same file by MP4BOX.
         If RECORD.TITLE Is Nothing Then
-            ' AUDIO STREAM CAN BE DEMUX
             Return True
         Else
             'MUX SUBTITLE
@@ -770,8 +764,6 @@ Private Sub STAGE_ALL_RUNNING()
         FORM_PROCESS.__task = LIST_INDEX + 1
         FORM_PROCESS.__value = 0
 
-        'STAGE 000 PREPARE LIST RECORD
-
         LISTS(LIST_INDEX) = STAGE_000_PREPARE(LISTS(LIST_INDEX))
         ' STAGE_000 must run first, because it sets the temporary names that every later stage
         ' reads and STAGE_004 deletes.
@@ -782,8 +774,6 @@ Private Sub STAGE_ALL_RUNNING()
         If Not CONDITION Then
             ' A subtitle that can not be converted leaves the record out, counted as an error.
         ElseIf Config.ForceToTransCoding Then
-            ' ABOVE IS SHOW HOW TO CONVERT VIDEO TO MPEG4 & H.264 
-            ' & CONVERT AUDIO INTO AAC-LC
             If Config.ForceToUseOriginalIfCompatible Then
                 'IF ALREADY PATCH iPod/iPhone
                 If LISTS(LIST_INDEX).VIDEO.NeedToConvert Then
@@ -798,7 +788,6 @@ Private Sub STAGE_ALL_RUNNING()
             End If
         Else
             'ALWAYS DEMUX IF SOME AUDIO STREAM IS INCOMPATIBLE
-            'IF VIDEO IS NOT COMPATIBLE PROCESS WITH TRANSCODING AUDIO
             If LISTS(LIST_INDEX).VIDEO.NeedToConvert Then
                 ' An incompatible video without forced transcoding is not processed, and it is
                 ' counted as an error in the summary.
@@ -824,15 +813,11 @@ Private Sub STAGE_ALL_RUNNING()
             End If
         End If
 
-        'STAGE 002 TRANSCODING
         If CONDITION_TRANSCODE Then
             ' A record counts as a success only when the convert stage, the tag fixing and the
             ' rename all return True.
             If STAGE_003_FIXING(LISTS(LIST_INDEX)) Then
-                'STAGE 003 FIXING TAG DESCRIPTION FOR SHOW SUBTITLE IN IPOD
-                'PRIVATE RUN + TEMP CHANGE NAME IN REVERT
                 If STAGE_004_RENAME(LISTS(LIST_INDEX)) Then
-                    ' STAGE 004 Rename (With Rule TARGET Vs TARGET.TEMP)
                     LIST_SUCCESS = LIST_SUCCESS + 1
                 End If
             End If
@@ -918,8 +903,6 @@ Public Function PROCESS_TITLE(ByVal SubFolder As String, ByVal Filename As Strin
     Dim TITLE_LIST(), TEMP_LIST() As String
     Dim Index, INDEX_TITLE As Integer
 
-    Dim ID() As String
-
     Filename = ("" & Filename).Trim
 
     If Not Filename = "" Then
@@ -934,8 +917,7 @@ Public Function PROCESS_TITLE(ByVal SubFolder As String, ByVal Filename As Strin
         Title_Name = Path.GetFileNameWithoutExtension(Path.GetFullPath(Filename))
 
         If File.Exists(SubFolder & Title_Name & ".srt") Then
-            ID = New String() {SubFolder & Title_Name & ".srt"}
-            TITLE_LIST = ID
+            TITLE_LIST = New String() {SubFolder & Title_Name & ".srt"}
         End If
 
 
@@ -970,8 +952,7 @@ Public Function PROCESS_TITLE(ByVal SubFolder As String, ByVal Filename As Strin
 
         If File.Exists(SubFolder & Title_Name & ".smi") Then
             If TEMP_LIST Is Nothing Then
-                ID = New String() {SubFolder & Title_Name & ".smi"}
-                TEMP_LIST = ID
+                TEMP_LIST = New String() {SubFolder & Title_Name & ".smi"}
             Else
                 ReDim Preserve TEMP_LIST(0 To TEMP_LIST.Length)
                 TEMP_LIST(TEMP_LIST.Length - 1) = SubFolder & Title_Name & ".smi"

@@ -10,7 +10,6 @@ Public Class frmProcess
         lstLog.Visible = False
     End Sub
 
-    'internal var
     Dim varStop As Boolean = False
     Dim varTasks As Integer = 0
     Dim varTask As Integer = 0

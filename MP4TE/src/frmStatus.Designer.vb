@@ -25,7 +25,7 @@ Partial Class frmStatus
         Me.components = New System.ComponentModel.Container
         Me.txtMessage = New System.Windows.Forms.Label
         Me.btnCancel = New System.Windows.Forms.Button
-        Me.CheckBox1 = New System.Windows.Forms.CheckBox
+        Me.chkDetail = New System.Windows.Forms.CheckBox
         Me.lbMessage = New System.Windows.Forms.ListBox
         Me.timer = New System.Windows.Forms.Timer(Me.components)
         Me.SuspendLayout()
@@ -50,16 +50,16 @@ Partial Class frmStatus
         Me.btnCancel.Text = "Cancel"
         Me.btnCancel.UseVisualStyleBackColor = True
         '
-        'CheckBox1
+        'chkDetail
         '
-        Me.CheckBox1.AutoSize = True
-        Me.CheckBox1.Location = New System.Drawing.Point(384, 65)
-        Me.CheckBox1.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
-        Me.CheckBox1.Name = "CheckBox1"
-        Me.CheckBox1.Size = New System.Drawing.Size(68, 19)
-        Me.CheckBox1.TabIndex = 16
-        Me.CheckBox1.Text = "Detail"
-        Me.CheckBox1.UseVisualStyleBackColor = True
+        Me.chkDetail.AutoSize = True
+        Me.chkDetail.Location = New System.Drawing.Point(384, 65)
+        Me.chkDetail.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
+        Me.chkDetail.Name = "chkDetail"
+        Me.chkDetail.Size = New System.Drawing.Size(68, 19)
+        Me.chkDetail.TabIndex = 16
+        Me.chkDetail.Text = "Detail"
+        Me.chkDetail.UseVisualStyleBackColor = True
         '
         'lbMessage
         '
@@ -81,7 +81,7 @@ Partial Class frmStatus
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(464, 109)
         Me.Controls.Add(Me.lbMessage)
-        Me.Controls.Add(Me.CheckBox1)
+        Me.Controls.Add(Me.chkDetail)
         Me.Controls.Add(Me.btnCancel)
         Me.Controls.Add(Me.txtMessage)
         Me.Font = New System.Drawing.Font("Courier New", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -94,7 +94,7 @@ Partial Class frmStatus
     End Sub
     Friend WithEvents txtMessage As System.Windows.Forms.Label
     Friend WithEvents btnCancel As System.Windows.Forms.Button
-    Friend WithEvents CheckBox1 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDetail As System.Windows.Forms.CheckBox
     Friend WithEvents lbMessage As System.Windows.Forms.ListBox
     Friend WithEvents timer As System.Windows.Forms.Timer
 End Class

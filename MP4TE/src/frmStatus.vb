@@ -4,10 +4,8 @@ Imports System.IO
 ''' Runs Executable with CommandLine and shows each line of its standard output.
 ''' </summary>
 Public Class frmStatus
-    'slot
     Public Executable As String = ""
     Public CommandLine As String = ""
-    'var
     Dim MyProcess As New Process
     Sub Wait()
 
@@ -40,8 +38,8 @@ Public Class frmStatus
         Me.Dispose()
     End Sub
 
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
-        If CheckBox1.Checked Then
+    Private Sub chkDetail_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkDetail.CheckedChanged
+        If chkDetail.Checked Then
             Me.Height = 590
         Else
             Me.Height = 135

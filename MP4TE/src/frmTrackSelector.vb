@@ -3,7 +3,7 @@ Public Class frmTrackSelector
 
     Private varTrack As NORRALIN.TRACK_LIST_RECORD
     Private SRT As New NORRALIN.SUBTITLE
-    Private TOOL As New NORRALIN.COMMON(0)
+    Private TOOL As New NORRALIN.COMMON(NORRALIN.BYTE_ORDER.INTEL)
 
 
     Public Property __record() As NORRALIN.TRACK_LIST_RECORD
@@ -56,43 +56,31 @@ Public Class frmTrackSelector
     Private Sub SetRecordVideo(ByVal Control As CheckedListBox, ByVal Video As NORRALIN.VIDEO_RECORD)
         Dim txt As String
         Dim sub_txt As String
-        Dim bvop As Boolean
-        Dim gmc As Single
-        Dim qpel As Boolean
-        Dim pbs As Boolean
 
         txt = "VIDEO - " & SRT.__ToSRTime(varTrack.VIDEO.Length) & " "
         txt += Video.Format & " " & Video.Profile & " "
-        Select Case Video.Format.ToUpper
-            Case "H264" : '
-            Case "AVC1" : '
-        End Select
         txt += Video.Width & "x" & Video.Height & " "
         txt += Video.FPS & "fps "
         ' Integer division drops the remainder: 1500999 bps shows as 1500kbps.
         txt += Video.Bitrate \ 1000 & "kbps "
 
         sub_txt = ""
-        bvop = Video.__BVOP         ' bvop
-        If bvop Then
+        If Video.__BVOP Then
             sub_txt += "BVOP"
         End If
-        If Video.__CABAC Then       ' cabac
+        If Video.__CABAC Then
             If sub_txt <> "" Then sub_txt += "/"
             sub_txt += "CABAC"
         End If
-        qpel = Video.__QPel         ' qpel
-        If qpel Then
+        If Video.__QPel Then
             If sub_txt <> "" Then sub_txt += "/"
             sub_txt += "QPel"
         End If
-        gmc = Video.__GMC           ' gmc
-        If gmc <> 0 Then
+        If Video.__GMC <> 0 Then
             If sub_txt <> "" Then sub_txt += "/"
             sub_txt += "GMC=" & Video.__GMC
         End If
-        pbs = Video.__PacketBitStream ' packet stream
-        If pbs Then
+        If Video.__PacketBitStream Then
             If sub_txt <> "" Then sub_txt += "/"
             sub_txt += "PBS"
         End If

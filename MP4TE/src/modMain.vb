@@ -50,7 +50,7 @@ Module modMain
         Dim VideoScreenSize As VideoScreenSize
         Dim VideoBitRate As VideoBitRate
         Dim AudioBitRate As AudioBitRate
-        Dim AudioNomalization As Boolean
+        Dim AudioNormalization As Boolean
     End Structure
 
     ''' <summary>
@@ -67,7 +67,7 @@ Module modMain
         Config.VideoScreenSize = VideoScreenSize._Automatic
         Config.VideoBitRate = VideoBitRate._750kpbs
         Config.AudioBitRate = AudioBitRate._Automatic
-        Config.AudioNomalization = False
+        Config.AudioNormalization = False
     End Sub
 
     Public Sub OPTION_Load(Filename As String)
@@ -84,7 +84,7 @@ Module modMain
                 Config.VideoScreenSize = CType(CInt(LineInput(a).Trim), VideoScreenSize)
                 Config.VideoBitRate = CType(CInt(LineInput(a).Trim), VideoBitRate)
                 Config.AudioBitRate = CType(CInt(LineInput(a).Trim), AudioBitRate)
-                Input(a, Config.AudioNomalization)
+                Input(a, Config.AudioNormalization)
             Finally
                 FileClose(a)
             End Try
@@ -107,7 +107,7 @@ Module modMain
         PrintLine(a, Config.VideoScreenSize)
         PrintLine(a, Config.VideoBitRate)
         PrintLine(a, Config.AudioBitRate)
-        PrintLine(a, Config.AudioNomalization)
+        PrintLine(a, Config.AudioNormalization)
         FileClose(a)
     End Sub
 

@@ -182,7 +182,7 @@ Public Class AVI
 
     End Enum
 
-    Public Structure WAVEINFOHEADER
+    Public Structure WAVEFORMATEX
         Public FormatTag As WAVE_FORMAT     '2 bytes
         Public Channels As Int16            '2 bytes
         Public SamplesPerSec As Int32       '4 bytes
@@ -237,7 +237,7 @@ Public Class AVI
             End With
         End Set
     End Property
-    Private Property __strf_auds(ByVal SeekIndex As Long) As WAVEINFOHEADER
+    Private Property __strf_auds(ByVal SeekIndex As Long) As WAVEFORMATEX
         Get
 
             With __strf_auds
@@ -252,7 +252,7 @@ Public Class AVI
 
 
         End Get
-        Set(value As WAVEINFOHEADER)
+        Set(value As WAVEFORMATEX)
 
             With value
                 IOS.__int16(SeekIndex + 0) = DirectCast(.FormatTag, Int16)
@@ -269,7 +269,7 @@ Public Class AVI
 
     ''' <summary>
     ''' The strh stream type picks the layout. vids reads BITMAPINFOHEADER and auds reads
-    ''' WAVEINFOHEADER. txts or any other type leaves RAW Nothing, which TRACKLIST never casts.
+    ''' WAVEFORMATEX. txts or any other type leaves RAW Nothing, which TRACKLIST never casts.
     ''' </summary>
     Private Property __strf(ByVal SeekIndex As Long, ByVal Type As String) As strf_record
         Get
@@ -299,7 +299,7 @@ Public Class AVI
 
                 ElseIf Type = "auds" Then
 
-                    __strf_auds(SeekIndex) = DirectCast(.RAW, WAVEINFOHEADER)
+                    __strf_auds(SeekIndex) = DirectCast(.RAW, WAVEFORMATEX)
 
                 ElseIf Type = "txts" Then
 
@@ -646,18 +646,18 @@ Public Class AVI
                         RET.AUDIO(RET.AUDIO.Length - 1).Filename = IOS.__filename
                         RET.AUDIO(RET.AUDIO.Length - 1).TrackID = i
 
-                        RET.AUDIO(RET.AUDIO.Length - 1).SamplingRate = (CType(strf.RAW, WAVEINFOHEADER).SamplesPerSec)
+                        RET.AUDIO(RET.AUDIO.Length - 1).SamplingRate = (CType(strf.RAW, WAVEFORMATEX).SamplesPerSec)
                         ' Audio and subtitle tracks take RET.VIDEO.Length as it stands when they
                         ' are reached, so their length depends on the video track coming earlier
                         ' in TRACKS.
                         RET.AUDIO(RET.AUDIO.Length - 1).Length = RET.VIDEO.Length
                         ' AvgBytesPerSec counts bytes, so multiplying by 8 gives bits per second:
                         ' 16000 becomes 128000.
-                        RET.AUDIO(RET.AUDIO.Length - 1).BitRate = (CType(strf.RAW, WAVEINFOHEADER).AvgBytesPerSec * 8)
-                        RET.AUDIO(RET.AUDIO.Length - 1).Channels = (CType(strf.RAW, WAVEINFOHEADER).Channels)
+                        RET.AUDIO(RET.AUDIO.Length - 1).BitRate = (CType(strf.RAW, WAVEFORMATEX).AvgBytesPerSec * 8)
+                        RET.AUDIO(RET.AUDIO.Length - 1).Channels = (CType(strf.RAW, WAVEFORMATEX).Channels)
                         ' ToString gives the member name, such as MP3 for &H55. A tag not in
                         ' WAVE_FORMAT comes out as its number.
-                        RET.AUDIO(RET.AUDIO.Length - 1).Format = (CType(strf.RAW, WAVEINFOHEADER).FormatTag.ToString)
+                        RET.AUDIO(RET.AUDIO.Length - 1).Format = (CType(strf.RAW, WAVEFORMATEX).FormatTag.ToString)
                         RET.AUDIO(RET.AUDIO.Length - 1).TemporaryFilename = ""
 
                     Case "txts"
